@@ -1,0 +1,11 @@
+namespace ProjectSpecPrint
+{
+    /// <summary>
+    /// Empty class with no state or behaviour.
+    /// </summary>
+    class SIFComm
+    {
+        public SIFComm()
+        { }
+    }
+}
