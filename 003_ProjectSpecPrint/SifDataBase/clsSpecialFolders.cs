@@ -1,0 +1,11 @@
+namespace SifDataBase
+{
+    /// <summary>
+    /// StartForm only constructs it; it holds nothing.
+    /// </summary>
+    public class clsSpecialFolders
+    {
+        public clsSpecialFolders()
+        { }
+    }
+}

@@ -1,0 +1,186 @@
+''' <summary>Each job of frmMain, run through the form's own controls and handlers.</summary>
+Public Class FrmMainTests
+
+    <Fact>
+    Public Sub Start_ShowsIniValuesLicencesAndMachineState()
+        Dim root = NewRoot()
+        WritePrivateProfileString("PSCatalogsInstalledINI", "Path", "C:\Cats", path_progdata & "\LanleVel\PSInstalledPointer.ini")
+        WritePrivateProfileString("LanbenexSymbols", "Path", "C:\OldSyms", path_windir & "\PSSymbolsPointer.ini")
+        Touch(path_notify & "\betalocal.test")
+        Using frm = ShowForm()
+            Assert.Equal("C:\Cats", frm.txtCats.Text)
+            Assert.Equal("C:\OldSyms", frm.txtSyms.Text)
+            Assert.Equal(path_progdata & "\LanleVel\Data\Catalogs", frm.txtSymCats.Text)
+            Assert.Equal("", frm.txtR22.Text)
+            Assert.Equal(14, frm.DataGridView1.Rows.Count)
+            Assert.Equal("Add", frm.DataGridView1.Rows(0).Cells(3).Value)
+            Assert.True(frm.rdoBetaLocal.Checked)
+            Assert.False(frm.btnDelRSA.Enabled)
+            Assert.True(frm.btnUAC.Enabled)
+            Assert.Equal("FAILED", frm.Label11.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub IniPointers_DefaultWritesBothCopies_ClearedRBoxDeletesItsSection()
+        Dim root = NewRoot()
+        Dim newIni = path_progdata & "\LanleVel\PSSymbolsPointer.ini"
+        WritePrivateProfileString("ProgramFiles2018", "Path", "C:\R22", newIni)
+        Using frm = ShowForm()
+            Assert.Equal("C:\R22", frm.txtR22.Text)
+            frm.txtR22.Text = ""
+            frm.btnR21Default.PerformClick()
+            frm.btnSymDefault.PerformClick()
+        End Using
+        Dim syms = path_progdata & "\LanleVel\Data\Symbols"
+        Assert.Equal(syms, ReadINI(newIni, "LanbenexSymbols", "PATH", ""))
+        Assert.Equal(syms, ReadINI(path_windir & "\PSSymbolsPointer.ini", "LanbenexSymbols", "PATH", ""))
+        Assert.Equal(path_progfiles86 & "\LanleVel\ProjectSymbols\R21", ReadINI(newIni, "ProgramFiles2017", "PATH", ""))
+        Assert.Equal("none", ReadINI(newIni, "ProgramFiles2018", "PATH", "none"))
+        Assert.DoesNotContain("ProgramFiles2018", IO.File.ReadAllText(newIni))
+    End Sub
+
+    <Fact>
+    Public Sub BuildIni_NumbersFoldersAddsSuffixMapsSymbolNamesAndSkipsSevenCharacterFolders()
+        Dim root = NewRoot()
+        Dim setup = Sub(folder As String, name As String)
+                        Dim f = path_cat & "\" & folder & "\CATSETUP.INI"
+                        WritePrivateProfileString("Manufacturers", "1", name, f)
+                        WritePrivateProfileString(name & " SETUP INFO", "Date", "2015-03-01", f)
+                        WritePrivateProfileString(name & " UPDATE CATALOGS", "NUMENTRIES", "1", f)
+                        WritePrivateProfileString(name & " UPDATE CATALOGS", "1", "UPD" & folder, f)
+                    End Sub
+        setup("ABC1503", "ACME")
+        setup("STC", "STEELCASE USA")
+        IO.Directory.CreateDirectory(path_cat & "\EMPTY")
+        Dim cats = path_cat & "\PSCatalogsInstalled.ini"
+        Dim syms = path_cat & "\PSSymbolsInstalled.ini"
+        Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.OK)
+            frm.Button1.PerformClick()
+            frm.Button2.PerformClick()
+            Assert.Equal(2, answer.Count)
+        End Using
+        Assert.Equal("2", ReadINI(cats, "Installed Manufacturers", "NUMENTRIES", ""))
+        Dim names = {ReadINI(cats, "Installed Manufacturers", "1", ""), ReadINI(cats, "Installed Manufacturers", "2", "")}
+        Assert.Contains("ACME 2015_03", names)
+        Assert.Contains("STEELCASE USA", names)
+        Assert.Equal("ABC1503", ReadINI(cats, "ACME 2015_03", "MFG", ""))
+        Assert.Equal("UPDABC1503 2015_03", ReadINI(cats, "ACME 2015_03", "1", ""))
+        Assert.Equal("ACME 2015_03", ReadINI(cats, "UPDABC1503 2015_03", "MFG", ""))
+        Assert.Equal("1", ReadINI(syms, "Installed Manufacturers", "NUMENTRIES", ""))
+        Assert.Equal("STEELCASE", ReadINI(syms, "Installed Manufacturers", "1", ""))
+        Assert.Equal("STC", ReadINI(syms, "STEELCASE", "MFG", ""))
+    End Sub
+
+    <Fact>
+    Public Sub BetaButtons_SwitchTheMarkerFiles()
+        Dim root = NewRoot()
+        Dim beta = path_notify & "\beta.test", local = path_notify & "\betalocal.test"
+        Using frm = ShowForm()
+            frm.rdoBeta.PerformClick()
+            Assert.True(IO.File.Exists(beta))
+            frm.rdoBetaLocal.PerformClick()
+            Assert.True(IO.File.Exists(local))
+            Assert.False(IO.File.Exists(beta))
+            frm.rdoNormal.PerformClick()
+            Assert.False(IO.File.Exists(local) Or IO.File.Exists(beta))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRsa_RemovesTheFolder()
+        Dim root = NewRoot()
+        Touch(path_rsa & "\MachineKeys\key")
+        Using frm = ShowForm()
+            frm.btnDelRSA.PerformClick()
+        End Using
+        Assert.False(IO.Directory.Exists(path_rsa))
+    End Sub
+
+    <Fact>
+    Public Sub LicenceGrid_RemoveDeletesTheFile_AddIsRefused()
+        Dim root = NewRoot()
+        Touch(path_spec_code)
+        Using frm = ShowForm()
+            Assert.Equal("Remove", frm.DataGridView1.Rows(0).Cells(3).Value)
+            Raise(frm, "DataGridView1_CellContentClick", New DataGridViewCellEventArgs(3, 0))
+            Assert.False(IO.File.Exists(path_spec_code))
+            Assert.Equal("Add", frm.DataGridView1.Rows(0).Cells(3).Value)
+            Raise(frm, "DataGridView1_CellContentClick", New DataGridViewCellEventArgs(3, 1))
+            Assert.False(IO.File.Exists(path_sym_code))
+            Assert.Equal("Add", frm.DataGridView1.Rows(1).Cells(3).Value)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SoftwareFileChecker_ListsEachFile_FailingRowsMaroon()
+        Dim root = NewRoot()
+        Touch(path_pswin4)
+        Using frm = ShowForm()
+            frm.TabControl1.SelectedTab = frm.TabPage3
+            Dim rows = frm.DataGridView2.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).ToList()
+            Assert.Equal(31, rows.Count)
+            Dim ok = rows.Single(Function(r) r.Cells(0).Value = path_pswin4)
+            Assert.Equal({"True", "True"}, {ok.Cells(1).Value, ok.Cells(2).Value})
+            Assert.NotEqual(Drawing.Color.Maroon, ok.DefaultCellStyle.BackColor)
+            Dim missing = rows.Single(Function(r) r.Cells(0).Value = path_spec_code)
+            Assert.Equal("False", missing.Cells(1).Value)
+            Assert.Equal(Drawing.Color.Maroon, missing.DefaultCellStyle.BackColor)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DataPermissionChecker_ScansCatalogSupportAndSymbolFiles()
+        Dim root = NewRoot()
+        Touch(path_cadcat & "\ACME\ACME.cat")
+        Touch(path_mfgsup & "\acme.mfg")
+        Touch(path_syms & "\acme.dwg")
+        Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.Yes)
+            frm.TabControl1.SelectedTab = frm.TabPage4
+            Dim until = Date.Now.AddSeconds(20)
+            While frm.DataGridView3.DataSource Is Nothing AndAlso Date.Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Dim table As DataTable = frm.DataGridView3.DataSource
+            Assert.Equal(3, table.Rows.Count)
+            Assert.All(table.Rows.Cast(Of DataRow), Sub(r) Assert.Equal("True", r("Writable")))
+            Assert.Equal({"ACME.cat", "acme.mfg", "acme.dwg"}, table.Rows.Cast(Of DataRow).Select(Function(r) IO.Path.GetFileName(r("Location"))))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AddAutoCadPaths_AddsPsPlaceOnceTrustedPathsAndLoader_PanelPathsChangeNothing()
+        Dim root = NewRoot()
+        Dim entry = "SOFTWARE\Autodesk\AutoCAD\R20.0\ACAD-E001:409"
+        Dim ini = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\ProjectMatrix\PSSymbolsPointer.ini"
+        Try
+            WritePrivateProfileString("ProgramFiles2015", "PATH", "C:\PM\2015\", ini)
+            WritePrivateProfileString("ProgramFiles2013", "PATH", "C:\PM\2013\", ini)
+            Registry.LocalMachine.CreateSubKey(entry).Close()
+            Using general = Registry.CurrentUser.CreateSubKey(entry & "\Profiles\<<Unnamed Profile>>\General"),
+                  variables = Registry.CurrentUser.CreateSubKey(entry & "\Profiles\<<Unnamed Profile>>\Variables")
+                general.SetValue("ACAD", "C:\Support;")
+                variables.SetValue("TRUSTEDPATHS", "C:\Trusted")
+            End Using
+            Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.OK)
+                frm.btnAddPaths.PerformClick()
+                frm.btnAddPaths.PerformClick()
+                frm.btnAddPanel.PerformClick()
+                Assert.Equal(3, answer.Count)
+            End Using
+            ' Read the keys under the names the program opens them by: Mono keeps one handle a name.
+            Dim profiles = entry.Replace("\", "\\") & "\\Profiles\\<<Unnamed Profile>>\\"
+            Assert.Equal("C:\Support;C:\PM\2015;", Registry.CurrentUser.OpenSubKey(profiles & "General").GetValue("ACAD"))
+            ' Mono's Path.GetDirectoryName answers with "/" separators.
+            Assert.Equal("C:\Trusted;C:\PM\...", Registry.CurrentUser.OpenSubKey(profiles & "Variables").GetValue("TRUSTEDPATHS").Replace("/", "\"))
+            Dim app = Registry.CurrentUser.OpenSubKey(entry.Replace("\", "\\") & "\\Applications\\PSPlace")
+            Assert.Equal("PSPLACE", app.GetValue("DESCRIPTION"))
+            Assert.Equal(2, app.GetValue("LOADCTRLS"))
+            Assert.Equal("C:\PM\2015\PSPlace20x64.arx", app.GetValue("LOADER"))
+        Finally
+            IO.File.Delete(ini)
+        End Try
+    End Sub
+
+End Class
