@@ -14,7 +14,7 @@ if [ -n "$need" ]; then
 fi
 
 tests=(004_TechTools/tests/TechTools.Tests.vbproj 003_ProjectSpecPrint/tests/ProjectSpecPrint.Tests.csproj)
-for proj in "${tests[@]}"; do
+for proj in stubs/C1/C1.csproj "${tests[@]}"; do
   dotnet build -c Release -nologo -v q "$proj" || { echo "build failed: $proj"; exit 1; }
 done
 
