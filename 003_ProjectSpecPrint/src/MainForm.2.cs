@@ -8,8 +8,6 @@ using C1.Win.C1Ribbon;
 using C1.Win.C1Command;
 using C1.C1Report;
 using ProjectSpecPrint.Forms;
-using ProjectSpecPrint.UserInterface;
-using ProjectSpecPrint.Config;
 using ProjectSpecPrint.Util;
 using C1.Win.C1Preview;
 using C1.C1Preview.Export;

@@ -1,15 +1,12 @@
-using Sif5BLL.Report;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Sif5BLL.Global;
 using System.Xml.Serialization;
 using C1.Win.C1Ribbon;
 using C1.Win.C1Command;
 using C1.C1Preview;
 using C1.C1Report;
 using C1.Win.C1Preview;
-using SifDataBase.Guess;
 using SifDataBase;
 using System.ComponentModel.Design;
 using C1.Win.C1ReportDesigner;

@@ -44,6 +44,9 @@ namespace C1.Win.C1Command
                     if (TabPages.Contains(p)) index++;
                 }
                 TabPages.Insert(index, page);
+                // Mono keeps showing the page that was at the selected index before the insert: select again
+                int sel = SelectedIndex;
+                if (sel >= 0 && TabPages.Count > 1) { SelectedIndex = sel == 0 ? 1 : 0; SelectedIndex = sel; }
             }
             finally { Moving = false; }
         }

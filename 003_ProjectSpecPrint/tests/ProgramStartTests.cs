@@ -1,0 +1,193 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using ProjectSpecPrint.Util;
+using SifDataBase;
+using Xunit;
+
+// the start tests share PSwin4.ini, the settings file and clsFile's static state with the database tests
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace ProjectSpecPrint.Tests
+{
+    /// <summary>
+    /// Starts the program through Program.Main as the host would (PSwin4.ini in the common
+    /// application-data folder), looks at the window it opens, and closes it.
+    /// </summary>
+    public class ProgramStartTests : IDisposable
+    {
+        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
+        static readonly string Templates = Path.Combine(Dir, "templates");
+        static readonly string Template = Path.Combine(Templates, "Standard.xml");
+        static readonly string IniPath = Path.Combine(Path.Combine(
+            Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "PSwin4.ini");
+        readonly string _oldIni;
+        readonly string _settings = Path.Combine(Path.GetTempPath(), "psp-test-" + Guid.NewGuid().ToString("N") + ".settings");
+
+        public ProgramStartTests()
+        {
+            _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
+            AppSettings.SettingsFile = _settings;
+        }
+
+        public void Dispose()
+        {
+            if (_oldIni != null)
+                File.WriteAllText(IniPath, _oldIni);
+            else if (File.Exists(IniPath))
+                File.Delete(IniPath);
+            File.Delete(_settings);
+        }
+
+        static T Get<T>(object o, string field)
+        {
+            return (T)o.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+        }
+
+        static string[] Texts(IEnumerable items)
+        {
+            return items.Cast<object>().Select(i => i.ToString()).ToArray();
+        }
+
+        /// <summary>
+        /// Writes PSwin4.ini, runs Program.Main on a UI thread, and once a window of type T is
+        /// shown, runs inspect on it and closes it. Any other window (a message box) fails the test.
+        /// Returns the SIF database file the run created (null when none).
+        /// </summary>
+        static string Start<T>(string function, Action<T> inspect) where T : Form
+        {
+            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
+            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
+                Path.Combine(Dir, "Example.sif"), Templates, function));
+            Exception error = null;
+            bool seen = false;
+            string db = null;
+            Thread ui = new Thread(() =>
+            {
+                int ticks = 0;
+                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 500 };
+                timer.Tick += delegate
+                {
+                    ticks++;
+                    if (ticks > 200)
+                        error = error ?? new TimeoutException("no window of the expected kind");
+                    foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
+                    {
+                        if (!(f is T) || ticks > 200)
+                        {
+                            error = error ?? new Exception("unexpected window: " + f.Text);
+                            f.Close();
+                        }
+                        else if (f.Visible && ticks > 4)
+                        {
+                            try { db = new clsFile().MDBPath(); seen = true; inspect((T)f); }
+                            catch (Exception ex) { error = error ?? ex; }
+                            timer.Stop();
+                            f.Close();
+                        }
+                    }
+                };
+                timer.Start();
+                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
+                catch (Exception ex) { error = error ?? ex; }
+                timer.Dispose();
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.Start();
+            Assert.True(ui.Join(TimeSpan.FromSeconds(120)), "the program did not end");
+            if (error != null)
+                throw new Exception("start " + function + " failed", error);
+            Assert.True(seen, "no " + typeof(T).Name + " was shown");
+            Assert.True(Application.OpenForms.Count == 0, "a window is left open");
+            return db;
+        }
+
+        [Fact]
+        public void Function1_ShowsTheTemplatePickerWithTheDefaultTemplates()
+        {
+            Start<StartForm>("1", f =>
+            {
+                Assert.Equal(new[] { "Standard" }, Texts(Get<ListBox>(f, "DefaultTemplates").Items));
+                Assert.Equal(new[] { "Line Item Listing", "Price Report" }, Texts(Get<ListBox>(f, "defaultReports").Items));
+            });
+        }
+
+        [Fact]
+        public void Function2_PreviewsTheMostRecentReport_AndClosingEndsTheProgram()
+        {
+            AppSettings.SaveList(AppGlobal.recentReports, new ArrayList { Template + "*Price Report" }, false);
+            int closed = LanleVel.Host.SpecPrintHost.ClosedCount;
+            string db = Start<MainForm>("2", f =>
+            {
+                C1.Win.C1Preview.C1PreviewPane preview = Get<C1.Win.C1Preview.C1PreviewPane>(f, "_preview");
+                Assert.True(preview.Visible);
+                Assert.Equal("Price Report", ((C1.C1Report.C1Report)preview.Document).ReportName);
+                Assert.True(preview.PageCount > 0);
+            });
+            Assert.NotNull(db);
+            Assert.False(File.Exists(db), "the SIF database is left behind");
+            Assert.True(LanleVel.Host.SpecPrintHost.ClosedCount > closed, "the host was not told");
+        }
+
+        [Fact]
+        public void Function2_WithoutRecentReports_ShowsThePicker()
+        {
+            Start<StartForm>("2", f => Assert.Equal(2, Get<ListBox>(f, "defaultReports").Items.Count));
+        }
+
+        [Fact]
+        public void Function3_DesignsTheTemplate_WithTheFieldListsFromTheSif()
+        {
+            string db = Start<MainForm>("3", f =>
+            {
+                Assert.Equal(new[] { "Line Item Listing", "Price Report" }, Texts(Get<ReportList>(f, "_reportList").Items));
+                Assert.True(f.Designer.Visible);
+                Assert.Equal("Line Item Listing", f.Designer.Report.ReportName);
+                Assert.Contains("Part_Number", Texts(Get<ListBox>(f, "lstDetailPart").Items));
+                Assert.Contains("Company_Name", Texts(Get<ListBox>(f, "lstProjectInfo").Items));
+                Assert.Contains("Sell_Price", Texts(Get<ListBox>(f, "lstCustomerSell").Items));
+                Assert.Contains("Total_Sell_Price", Texts(Get<ListBox>(f, "lstTotalPrice").Items));
+            });
+            Assert.NotNull(db);
+            Assert.False(File.Exists(db), "the SIF database is left behind");
+            // closing the designer remembers the template's report for the next preview
+            // (the program names the template as the folder from PSwin4.ini, a backslash and the file name)
+            string recent = (string)AppSettings.LoadList(AppGlobal.recentReports)[0];
+            Assert.EndsWith("Standard.xml*Line Item Listing", recent);
+            Assert.True(File.Exists(recent.Substring(0, recent.IndexOf('*'))));
+        }
+
+        [Fact]
+        public void RecentListsAndSettings_FollowTheirRules()
+        {
+            Assert.Empty(AppSettings.LoadList("nothing saved"));
+
+            ArrayList list = new ArrayList();
+            for (int i = 0; i < AppUtils.cMaxRecentFilesCount + 3; i++)
+                AppUtils.AddRecentReports(Template + "*R" + i, list);
+            AppUtils.AddRecentReports(Template + "*R5", list);
+            Assert.Equal(AppUtils.cMaxRecentFilesCount, list.Count);
+            Assert.Equal(Template + "*R5", list[0]);
+            Assert.Equal(Template + "*R12", list[1]);
+            Assert.Equal(1, list.Cast<string>().Count(s => s.EndsWith("*R5")));
+            Assert.Equal(list.Cast<string>(), AppSettings.LoadList(AppGlobal.recentReports).Cast<string>());
+
+            string gone = Path.Combine(Dir, "gone.xml");
+            AppSettings.changedList = false;
+            ArrayList files = AppSettings.removeBadFiles(new ArrayList { Template, gone });
+            Assert.Equal(new[] { Template }, files.Cast<string>());
+            Assert.True(AppSettings.changedList);
+            Assert.Null(AppSettings.removeBadReports(new ArrayList { Template + "*A" }));
+            Assert.Equal(new[] { Template + "*A" }, AppSettings.removeBadReports(new ArrayList { gone + "*B", Template + "*A" }).Cast<string>());
+
+            AppSettings.SaveList(AppGlobal.recentFiles, new ArrayList { gone, Template }, false);
+            Assert.Equal(1, AppSettings.CheckRecentFiles(AppGlobal.recentFiles, Template));
+            Assert.Equal(-1, AppSettings.CheckRecentFiles(AppGlobal.recentFiles, Path.Combine(Dir, "other.xml")));
+        }
+    }
+}

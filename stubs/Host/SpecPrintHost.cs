@@ -1,0 +1,59 @@
+// Stands in for the host program that starts SpecPrint (the SIF program: it writes PSwin4.ini and
+// the SIF to print, starts SpecPrint and waits for its notice that SpecPrint's window closed).
+// The host is absent here, so the notice is only recorded: a counter a test can read, and a line
+// appended to a log file.
+using System;
+using System.IO;
+
+namespace LanleVel.Host
+{
+	public static class SpecPrintHost
+	{
+		static int _closedCount;
+		static string _logFile;
+
+		/// <summary>
+		/// How many close notices arrived in this process.
+		/// </summary>
+		public static int ClosedCount
+		{
+			get { return _closedCount; }
+		}
+
+		/// <summary>
+		/// The file each notice is appended to; by default SpecPrintHost.log beside PSwin4.ini
+		/// (CommonApplicationData\LanleVel). Null or empty writes no file.
+		/// </summary>
+		public static string LogFile
+		{
+			get
+			{
+				if (_logFile == null)
+					_logFile = Path.Combine(Path.Combine(
+						Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "SpecPrintHost.log");
+				return _logFile;
+			}
+			set { _logFile = value; }
+		}
+
+		/// <summary>
+		/// Receives SpecPrint's notice that its window closed.
+		/// </summary>
+		public static void SpecPrintClosed(string function)
+		{
+			_closedCount++;
+			try
+			{
+				if (!string.IsNullOrEmpty(LogFile))
+					File.AppendAllText(LogFile, string.Format("{0:yyyy-MM-dd HH:mm:ss} SpecPrint closed (Function {1})\n",
+						DateTime.Now, function));
+			}
+			catch (IOException)
+			{
+			}
+			catch (UnauthorizedAccessException)
+			{
+			}
+		}
+	}
+}
