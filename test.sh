@@ -12,6 +12,9 @@ done
 if [ -n "$need" ]; then
   apt-get update -q >/dev/null && apt-get install -y -q $need >/dev/null || { echo "apt-get install failed"; exit 1; }
 fi
+# A CUPS queue printing to PDF (into the job owner's ~/PDF) stands in for a printer.
+pgrep -x cupsd >/dev/null || cupsd
+lpstat -p PDF >/dev/null 2>&1 || { lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E && lpadmin -d PDF; } >/dev/null 2>&1
 
 tests=(004_TechTools/tests/TechTools.Tests.vbproj 003_ProjectSpecPrint/tests/ProjectSpecPrint.Tests.csproj)
 for proj in stubs/C1/C1.csproj "${tests[@]}"; do

@@ -697,9 +697,7 @@ namespace ProjectSpecPrint
 
 		private void DoExit()
 		{
-			if (!DiscardChangesOK())
-				return;
-
+			// closing asks to save the changes (MainForm_FormClosing)
 			Close();
 		}
 

@@ -343,9 +343,10 @@ namespace ProjectSpecPrint
                 {
                     newField.Name = _Complete;
                     newField.Tag = _Complete;
-                    script += script_Complete;
                     if (e.Section != rootSection)
                         err = true;
+                    else
+                        script += script_Complete;
                 }
                 else if (_createInfo == "Pictures")
                 {
@@ -471,6 +472,9 @@ namespace ProjectSpecPrint
             }
             else if (btnField == this.rbtnItemNumber)
             {
+                CommonFields.SetupField(_designer.Report, ref newField, CommonFields.ItemLineNumber, script_Item_Header_OnFormat, script_Item_Detail_OnFormat);
+                if (e.Section != rootSection)
+                    err = true;
             }
             else if (btnField.Tag is C1.C1Report.Field)
             {

@@ -366,23 +366,24 @@ namespace ProjectSpecPrint
             if (!DiscardChangesOK())
                 return true;
 
-            TemplateFileName = AppDlgs.OpenFiles("Open template File", "*.xml");
+            // OpenFileInternal names the template once it has loaded its reports
+            string fileName = AppDlgs.OpenFiles("Open template File", "*.xml");
 
-            if (TemplateFileName == null)
+            if (fileName == null)
                 return false;
 
             var result = true;
             Cursor = Cursors.WaitCursor;
             try
             {
-                OpenFileInternal(TemplateFileName);
-                AddRecentFile(TemplateFileName);
+                OpenFileInternal(fileName);
+                AddRecentFile(fileName);
             }
             catch (Exception ex)
             {
                 ProjectSpecPrint.Util.AppUtils.Warn(string.Format("Cannot load '{0}' because of the following error:\r\n{1}",
-                                      TemplateFileName, ex.Message), "ProjectSpec Print");
-                DeleteRecentFile(TemplateFileName);
+                                      fileName, ex.Message), "ProjectSpec Print");
+                DeleteRecentFile(fileName);
                 result = false;
             }
 

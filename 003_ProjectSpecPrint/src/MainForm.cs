@@ -294,7 +294,8 @@ namespace ProjectSpecPrint
                     {
                         DoPreview();
                         DoPreviewPrint();
-                        Close();
+                        // closed once ShowDialog runs: under Mono a Close within Load disposes the form first
+                        BeginInvoke(new MethodInvoker(Close));
                     }
                 }
             }

@@ -332,6 +332,7 @@ namespace ProjectSpecPrint
                     Visible = false;
                     MainForm f = new MainForm(_sifPath, selectedFile, selectedSubReport, false, false);
                     f.ShowDialog();
+                    AppUtils.AddRecentReports(selectedFile + "*" + selectedSubReport, _recentReports);
                     //after opening the Editor, reset the templates combo
                     int sfi = selectedFileIndex;
                     int ssri = selectedSubReportIndex;
@@ -813,6 +814,8 @@ namespace ProjectSpecPrint
         {
             try
             {
+                // Mono's Help.ShowHelp does nothing, not even for a missing file
+                if (!File.Exists("ProjectSpec_help.chm")) throw new FileNotFoundException("Cannot find the help file ProjectSpec_help.chm.");
                 Help.ShowHelp(this, "ProjectSpec_help.chm", HelpNavigator.TopicId, "50");
             }
             catch (Exception ex)

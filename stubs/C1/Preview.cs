@@ -191,8 +191,10 @@ namespace C1.Win.C1Preview
                 pd.DefaultPageSettings.PaperSize = new PaperSize(r.Layout.PaperSize.ToString(), (int)(ps.Width / 14.4f), (int)(ps.Height / 14.4f));
                 pd.PrintPage += (s, e) =>
                 {
-                    e.Graphics.PageUnit = GraphicsUnit.Pixel;
-                    r.DrawPage(e.Graphics, page, e.Graphics.DpiX / 1440f, PointF.Empty);
+                    // Mono's printer graphics clips in the wrong units when drawing in pixels, so each
+                    // page goes to the printer as an image at the printer's resolution
+                    using (Bitmap img = r.GetPageImage(page, e.Graphics.DpiX))
+                        e.Graphics.DrawImage(img, 0, 0, e.PageBounds.Width, e.PageBounds.Height);
                     e.HasMorePages = ++page < r.PageImages.Count;
                 };
                 pd.Print();
