@@ -23,7 +23,11 @@ done
 
 # Tests get their own home (HKCU registry, settings) and machine registry, as a fresh Windows host would.
 scratch=$(mktemp -d)
-runner=$(ls -d ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+# The runner runs from a copy whose config keeps the process alive when a thread of Mono's own
+# file dialog fails (it lists folders on a worker that may outlive the dialog's window).
+cp -r ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48 "$scratch/runner"
+sed -i 's#<runtime>#<runtime><legacyUnhandledExceptionPolicy enabled="1" />#' "$scratch/runner/xunit.console.exe.config"
+runner="$scratch/runner/xunit.console.exe"
 passed=0; failed=0; status=0
 for proj in "${tests[@]}"; do
   dll="$(dirname "$proj")/bin/Release/net48/$(basename "${proj%.*}").dll"

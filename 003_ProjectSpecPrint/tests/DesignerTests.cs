@@ -196,7 +196,7 @@ namespace ProjectSpecPrint.Tests
                 {
                     foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
                     {
-                        if (f is MainForm || !f.Visible || !answered.Add(f))
+                        if (f is MainForm || !f.Visible || MonoFileDialog.Listing(f) || !answered.Add(f))
                             continue;
                         _shown.Add(DialogText(f));
                         if (_answers.Count > 0)
