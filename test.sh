@@ -23,6 +23,7 @@ done
 
 # Tests get their own home (HKCU registry, settings) and machine registry, as a fresh Windows host would.
 scratch=$(mktemp -d)
+mkdir -p "$scratch/Desktop"  # Mono's file dialogs start there, and refuse a home without one
 # The runner runs from a copy whose config keeps the process alive when a thread of Mono's own
 # file dialog fails (it lists folders on a worker that may outlive the dialog's window).
 cp -r ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48 "$scratch/runner"
