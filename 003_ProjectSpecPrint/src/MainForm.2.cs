@@ -1027,7 +1027,9 @@ namespace ProjectSpecPrint
 			if (e.Button == MouseButtons.Left)
 			{
 				// The drag only starts if the same item is still selected on MouseMove.
-				_downIndex = _reportList.SelectedIndex;
+				// The item under the mouse: Mono raises MouseDown before the list selects it.
+				ListViewItem downItem = _reportList.GetItemAt(e.X, e.Y);
+				_downIndex = (downItem != null) ? downItem.Index : -1;
 				_downPoint = new Point(e.X, e.Y);
 			}
 		}

@@ -591,5 +591,33 @@ namespace ProjectSpecPrint.Tests
                 Assert.Equal(ColumnLayoutEnum.Down, f.Designer.Report.Layout.ColumnLayout);
             });
         }
+
+        [Fact]
+        public void ReportList_DraggingAReportOntoAnother_MovesItThere()
+        {
+            Run(f =>
+            {
+                ReportList list = Get<ReportList>(f, "_reportList");
+                Rectangle from = list.Items[1].Bounds, to = list.Items[0].Bounds;
+                // Mono raises MouseDown before it selects the pressed item: the drag is still for that item
+                Raise(list, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, from.X + 5, from.Y + 3, 0));
+                list.SelectedIndex = 1;
+                Assert.Equal(1, Get<int>(f, "_downIndex"));
+                // then what MouseMove's DoDragDrop does (Mono holds it in its own loop till the button is up):
+                // the list's DragOver and DragDrop with the program's data on "Line Item Listing", and a move deletes the source
+                ReportItem moved = list.SelectedItem;
+                IDataObject data = (IDataObject)typeof(MainForm).GetMethod("BuildDataObject", Any).Invoke(f, null);
+                Cursor.Position = list.PointToScreen(new Point(to.X + 5, to.Y + 3));
+                typeof(MainForm).GetField("_dragSource", Any).SetValue(f, true);
+                DragEventArgs e = new DragEventArgs(data, 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy | DragDropEffects.Move, DragDropEffects.None);
+                Raise(list, "OnDragOver", e);
+                Assert.Equal(DragDropEffects.Move, e.Effect);
+                Raise(list, "OnDragDrop", e);
+                typeof(MainForm).GetField("_dragSource", Any).SetValue(f, false);
+                f.DeleteReport(moved, true);
+                Assert.Equal(new[] { "Price Report", "Line Item Listing" }, list.Items.Cast<object>().Select(o => o.ToString()).ToArray());
+                Assert.Equal("Price Report", f.Designer.Report.ReportName);
+            });
+        }
     }
 }
