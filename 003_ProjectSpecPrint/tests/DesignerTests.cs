@@ -20,72 +20,25 @@ namespace ProjectSpecPrint.Tests
     /// starts it (function 3, the example SIF, a scratch copy of the default templates) and driven
     /// through its field lists, the designer's mouse and drop handlers and the ribbon's items.
     /// </summary>
-    public class DesignerTests : IDisposable
+    public class DesignerTests : ProgramHarness
     {
-        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
-        static readonly string IniPath = Path.Combine(Path.Combine(
-            Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "PSwin4.ini");
-        const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
-
-        readonly string _oldIni;
-        readonly string _work = Path.Combine(Path.GetTempPath(), "psp-design-" + Guid.NewGuid().ToString("N"));
-        readonly Queue<Action<Form>> _answers = new Queue<Action<Form>>();
-        readonly List<string> _shown = new List<string>();  // caption and text of every dialog shown
-
-        public DesignerTests()
+        public DesignerTests() : base("psp-design-")
         {
-            _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
-            Directory.CreateDirectory(_work);
-            AppSettings.SettingsFile = Path.Combine(_work, "test.settings");
             File.Copy(Path.Combine(Dir, "templates", "Standard.xml"), Path.Combine(_work, "Standard.xml"));
-        }
-
-        public void Dispose()
-        {
-            if (_oldIni != null)
-                File.WriteAllText(IniPath, _oldIni);
-            else if (File.Exists(IniPath))
-                File.Delete(IniPath);
-            Directory.Delete(_work, true);
         }
 
         #region driving the program
 
-        static T Get<T>(object o, string field)
+        /// <summary>Runs the script on the designer (function 3), then closes it dropping the changes.</summary>
+        void Run(Action<MainForm> script)
         {
-            return (T)o.GetType().GetField(field, Any).GetValue(o);
+            Run("3", script, true);
         }
 
         /// <summary>Raises a control's event through its protected On… method, as Windows Forms does.</summary>
         static void Raise(Control c, string on, EventArgs e)
         {
             c.GetType().GetMethod(on, Any, null, new[] { e.GetType() }, null).Invoke(c, new object[] { e });
-        }
-
-        static IEnumerable<RibbonItem> Items(MainForm f)
-        {
-            return (IEnumerable<RibbonItem>)typeof(MainForm).GetMethod("AllRibbonItems", Any).Invoke(f, null);
-        }
-
-        /// <summary>Clicks a ribbon item (by name, or "menu/entry" for a drop-down's entry); it must be enabled.</summary>
-        static void Click(MainForm f, string name)
-        {
-            string[] part = name.Split('/');
-            RibbonItem item = Items(f).First(i => i.Name == part[0]);
-            if (part.Length > 1)
-                item = Items(f).First(i => i.Parent == item && i.Text == part[1]);
-            Assert.True(item.Enabled, name + " is disabled");
-            item.PerformClick();
-        }
-
-        /// <summary>The next dialog is a file dialog: the file name is typed and Open clicked.</summary>
-        void AnswerFile(string path)
-        {
-            _answers.Enqueue(d =>
-            {
-                d.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle != ComboBoxStyle.DropDownList).Text = path;
-                d.Controls.OfType<Button>().First(b => b.Text == "Open").PerformClick();
-            });
         }
 
         /// <summary>The next dialog is the expression editor: the expression is typed and OK clicked.</summary>
@@ -96,22 +49,6 @@ namespace ProjectSpecPrint.Tests
                 ((Forms.ScriptEditorForm)d).Expression = expression;
                 All(d).OfType<Button>().First(b => b.Text == "OK").PerformClick();
             });
-        }
-
-        static IEnumerable<Control> All(Control c)
-        {
-            return c.Controls.Cast<Control>().SelectMany(k => new[] { k }.Concat(All(k)));
-        }
-
-        void Answer(DialogResult result)
-        {
-            _answers.Enqueue(d => d.DialogResult = result);
-        }
-
-        static string DialogText(Form f)
-        {
-            FieldInfo text = f.GetType().GetField("msgbox_text", Any);
-            return f.Text + ": " + (text != null ? text.GetValue(f) : "");
         }
 
         /// <summary>A client point inside a section's band of the designer, dx/dy pixels from its top-left.</summary>
@@ -172,80 +109,6 @@ namespace ProjectSpecPrint.Tests
         static Field Field(MainForm f, string name)
         {
             return f.Designer.Report.Fields[name];
-        }
-
-        /// <summary>
-        /// Writes PSwin4.ini (the example SIF, the scratch template folder, function 3), runs
-        /// Program.Main on a UI thread and, once the designer's window shows, runs the script on it,
-        /// then closes the window dropping the changes. Dialogs get the queued answers in turn; a
-        /// dialog with no answer left fails the test.
-        /// </summary>
-        void Run(Action<MainForm> script)
-        {
-            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
-            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction=3\r\n",
-                Path.Combine(Dir, "Example.sif"), _work));
-            Exception error = null;
-            bool ran = false;
-            Thread ui = new Thread(() =>
-            {
-                int ticks = 0, seen = 0;
-                HashSet<Form> answered = new HashSet<Form>();
-                System.Windows.Forms.Timer dialogs = new System.Windows.Forms.Timer { Interval = 100 };
-                dialogs.Tick += delegate
-                {
-                    foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                    {
-                        if (f is MainForm || !f.Visible || MonoFileDialog.Listing(f) || !answered.Add(f))
-                            continue;
-                        _shown.Add(DialogText(f));
-                        if (_answers.Count > 0)
-                        {
-                            try { _answers.Dequeue()(f); }
-                            catch (Exception ex) { error = error ?? ex; f.DialogResult = DialogResult.Cancel; }
-                        }
-                        else
-                        {
-                            error = error ?? new Exception("unexpected window: " + DialogText(f));
-                            f.DialogResult = DialogResult.No;
-                        }
-                    }
-                    if (++ticks > 900)
-                    {
-                        error = error ?? new TimeoutException("the program did not end");
-                        foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                            f.Close();
-                    }
-                };
-                System.Windows.Forms.Timer start = new System.Windows.Forms.Timer { Interval = 200 };
-                start.Tick += delegate
-                {
-                    MainForm m = Application.OpenForms.OfType<MainForm>().FirstOrDefault();
-                    if (m == null || !m.Visible || ++seen < 3)
-                        return;
-                    start.Stop();
-                    ran = true;
-                    try { script(m); }
-                    catch (Exception ex) { error = error ?? ex; }
-                    _answers.Clear();
-                    Answer(DialogResult.No);
-                    if (!m.IsDisposed && m.Visible)
-                        m.Close();
-                };
-                dialogs.Start();
-                start.Start();
-                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
-                catch (Exception ex) { error = error ?? ex; }
-                start.Dispose();
-                dialogs.Dispose();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.Start();
-            Assert.True(ui.Join(TimeSpan.FromSeconds(100)), "the program did not end");
-            if (error != null)
-                throw new Exception("the designer's script failed; dialogs: " + string.Join(" | ", _shown), error);
-            Assert.True(ran, "the designer's window was not shown");
-            Assert.True(Application.OpenForms.Count == 0, "a window is left open");
         }
 
         #endregion

@@ -20,24 +20,12 @@ namespace ProjectSpecPrint.Tests
     /// through Program.Main as the host starts it (PSwin4.ini naming the example SIF and a scratch
     /// copy of the default template folder) and driven through its ribbon items.
     /// </summary>
-    public class FileAndPreviewTests : IDisposable
+    public class FileAndPreviewTests : ProgramHarness
     {
-        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
-        static readonly string IniPath = Path.Combine(Path.Combine(
-            Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "PSwin4.ini");
-        const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
-
-        readonly string _oldIni;
-        readonly string _work = Path.Combine(Path.GetTempPath(), "psp-file-" + Guid.NewGuid().ToString("N"));
         readonly string _template;                         // the program's name of the template copy
-        readonly Queue<Action<Form>> _answers = new Queue<Action<Form>>();
-        readonly List<string> _shown = new List<string>();  // caption and text of every dialog shown
 
-        public FileAndPreviewTests()
+        public FileAndPreviewTests() : base("psp-file-")
         {
-            _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
-            Directory.CreateDirectory(_work);
-            AppSettings.SettingsFile = Path.Combine(_work, "test.settings");
             // a taller detail section spreads the example SIF's three items over several pages
             File.WriteAllText(Path.Combine(_work, "Standard.xml"), File.ReadAllText(Path.Combine(Dir, "templates", "Standard.xml"))
                 .Replace("Type=\"Detail\" Visible=\"True\" Height=\"300\"", "Type=\"Detail\" Visible=\"True\" Height=\"6000\""));
@@ -45,139 +33,6 @@ namespace ProjectSpecPrint.Tests
             _template = _work + "\\Standard.xml";
         }
 
-        public void Dispose()
-        {
-            if (_oldIni != null)
-                File.WriteAllText(IniPath, _oldIni);
-            else if (File.Exists(IniPath))
-                File.Delete(IniPath);
-            Directory.Delete(_work, true);
-        }
-
-        #region driving the program
-
-        static T Get<T>(object o, string field)
-        {
-            return (T)o.GetType().GetField(field, Any).GetValue(o);
-        }
-
-        static void Call(object o, string method, params object[] args)
-        {
-            o.GetType().GetMethod(method, Any, null, args.Select(a => a.GetType()).ToArray(), null).Invoke(o, args);
-        }
-
-        static IEnumerable<RibbonItem> Items(MainForm f)
-        {
-            return (IEnumerable<RibbonItem>)typeof(MainForm).GetMethod("AllRibbonItems", Any).Invoke(f, null);
-        }
-
-        /// <summary>Clicks a ribbon item (by name, or "menu/entry" for a drop-down's entry) as a user can: it must be enabled.</summary>
-        static void Click(MainForm f, string name)
-        {
-            string[] part = name.Split('/');
-            RibbonItem item = Items(f).First(i => i.Name == part[0]);
-            if (part.Length > 1)
-                item = Items(f).First(i => i.Parent == item && i.Text == part[1]);
-            Assert.True(item.Enabled, name + " is disabled");
-            item.PerformClick();
-        }
-
-        /// <summary>The next dialog gets this result.</summary>
-        void Answer(DialogResult result)
-        {
-            _answers.Enqueue(f => f.DialogResult = result);
-        }
-
-        /// <summary>The next dialog is a file dialog: the file name is typed and Open/Save clicked.</summary>
-        void AnswerFile(string path)
-        {
-            _answers.Enqueue(f =>
-            {
-                f.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle != ComboBoxStyle.DropDownList).Text = path;
-                f.Controls.OfType<Button>().First(b => b.Text == "Open" || b.Text == "Save").PerformClick();
-            });
-        }
-
-        static string DialogText(Form f)
-        {
-            FieldInfo text = f.GetType().GetField("msgbox_text", Any);
-            return f.Text + ": " + (text != null ? text.GetValue(f) : string.Join(" ", All(f).Select(c => c.Text)));
-        }
-
-        /// <summary>
-        /// Writes PSwin4.ini (the example SIF, the scratch template folder, the function), runs
-        /// Program.Main on a UI thread and, once the designer's window shows, runs the script on it;
-        /// the window is closed after the script unless the script closed it. Dialogs get the queued
-        /// answers in turn; a dialog with no answer left fails the test (and is answered No).
-        /// </summary>
-        void Run(string function, Action<MainForm> script)
-        {
-            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
-            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
-                Path.Combine(Dir, "Example.sif"), _work, function));
-            Exception error = null;
-            bool ran = false;
-            Thread ui = new Thread(() =>
-            {
-                int ticks = 0, seen = 0;
-                HashSet<Form> answered = new HashSet<Form>();
-                System.Windows.Forms.Timer dialogs = new System.Windows.Forms.Timer { Interval = 100 };
-                dialogs.Tick += delegate
-                {
-                    foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                    {
-                        if (f is MainForm || !f.Visible || MonoFileDialog.Listing(f) || !answered.Add(f))
-                            continue;
-                        _shown.Add(DialogText(f));
-                        if (_answers.Count > 0)
-                        {
-                            try { _answers.Dequeue()(f); }
-                            catch (Exception ex) { error = error ?? ex; f.DialogResult = DialogResult.Cancel; }
-                        }
-                        else
-                        {
-                            error = error ?? new Exception("unexpected window: " + DialogText(f));
-                            f.DialogResult = DialogResult.No;
-                        }
-                    }
-                    if (++ticks > 900)
-                    {
-                        error = error ?? new TimeoutException("the program did not end");
-                        foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                            f.Close();
-                    }
-                };
-                System.Windows.Forms.Timer start = new System.Windows.Forms.Timer { Interval = 200 };
-                start.Tick += delegate
-                {
-                    MainForm m = Application.OpenForms.OfType<MainForm>().FirstOrDefault();
-                    if (m == null || !m.Visible || ++seen < 3)
-                        return;
-                    start.Stop();
-                    ran = true;
-                    try { script(m); }
-                    catch (Exception ex) { error = error ?? ex; }
-                    if (!m.IsDisposed && m.Visible)
-                        m.Close();
-                };
-                dialogs.Start();
-                start.Start();
-                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
-                catch (Exception ex) { error = error ?? ex; }
-                start.Dispose();
-                dialogs.Dispose();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.Start();
-            Assert.True(ui.Join(TimeSpan.FromSeconds(100)), "the program did not end");
-            if (error != null)
-                throw new Exception("function " + function + " failed; dialogs: " + string.Join(" | ", _shown), error);
-            Assert.True(ran, "the designer's window was not shown");
-            Assert.Empty(_answers);
-            Assert.True(Application.OpenForms.Count == 0, "a window is left open");
-        }
-
-        #endregion
 
         static int PdfPages(string file)
         {
@@ -321,11 +176,6 @@ namespace ProjectSpecPrint.Tests
         static CheckBox Check(Form f, string text)
         {
             return All(f).OfType<CheckBox>().First(c => c.Text == text);
-        }
-
-        static IEnumerable<Control> All(Control c)
-        {
-            return c.Controls.Cast<Control>().SelectMany(k => new[] { k }.Concat(All(k)));
         }
 
         [Fact]
