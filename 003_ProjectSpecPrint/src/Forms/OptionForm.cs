@@ -89,20 +89,7 @@ namespace ProjectSpecPrint.Forms
 			GridUnits = GridUnitsEnum.Inches;
 			DefaultExportFormat = 1;
 
-			Button ok = new Button(), cancel = new Button();
-			ok.Text = "OK";
-			ok.DialogResult = DialogResult.OK;
-			cancel.Text = "Cancel";
-			cancel.DialogResult = DialogResult.Cancel;
-			FlowLayoutPanel buttons = new FlowLayoutPanel();
-			buttons.FlowDirection = FlowDirection.RightToLeft;
-			buttons.AutoSize = true;
-			buttons.Dock = DockStyle.Fill;
-			buttons.Controls.AddRange(new Control[] { cancel, ok });
-			outer.Controls.Add(buttons);
-			outer.SetColumnSpan(buttons, 2);
-			AcceptButton = ok;
-			CancelButton = cancel;
+			DialogButtons.Add(this, outer);
 			Controls.Add(outer);
 		}
 

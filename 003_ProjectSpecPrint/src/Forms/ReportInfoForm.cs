@@ -49,20 +49,7 @@ namespace ProjectSpecPrint.Forms
 			table.Controls.Add(_applyToAll);
 			table.SetColumnSpan(_applyToAll, 2);
 
-			Button ok = new Button(), cancel = new Button();
-			ok.Text = "OK";
-			ok.DialogResult = DialogResult.OK;
-			cancel.Text = "Cancel";
-			cancel.DialogResult = DialogResult.Cancel;
-			FlowLayoutPanel buttons = new FlowLayoutPanel();
-			buttons.FlowDirection = FlowDirection.RightToLeft;
-			buttons.AutoSize = true;
-			buttons.Dock = DockStyle.Fill;
-			buttons.Controls.AddRange(new Control[] { cancel, ok });
-			table.Controls.Add(buttons);
-			table.SetColumnSpan(buttons, 2);
-			AcceptButton = ok;
-			CancelButton = cancel;
+			DialogButtons.Add(this, table);
 			Controls.Add(table);
 		}
 
