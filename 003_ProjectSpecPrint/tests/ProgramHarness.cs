@@ -12,23 +12,19 @@ using Xunit;
 namespace ProjectSpecPrint.Tests
 {
     /// <summary>
-    /// Starts the program through Program.Main as the host starts it (PSwin4.ini naming the example
-    /// SIF and a scratch copy of the default template folder) and drives it through its ribbon items,
-    /// answering its dialogs from a queue.
+    /// What every start of the program in a test needs: a scratch folder holding the settings file,
+    /// and PSwin4.ini written as the host writes it and put back as it was afterwards.
     /// </summary>
-    public abstract class ProgramHarness : IDisposable
+    public abstract class ProgramScratch : IDisposable
     {
         protected static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
         static readonly string IniPath = Path.Combine(Path.Combine(
             Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "PSwin4.ini");
-        protected const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
 
         readonly string _oldIni;
         protected readonly string _work;
-        protected readonly Queue<Action<Form>> _answers = new Queue<Action<Form>>();
-        protected readonly List<string> _shown = new List<string>();  // caption and text of every dialog shown
 
-        protected ProgramHarness(string name)
+        protected ProgramScratch(string name)
         {
             _work = Path.Combine(Path.GetTempPath(), name + Guid.NewGuid().ToString("N"));
             _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
@@ -36,13 +32,38 @@ namespace ProjectSpecPrint.Tests
             AppSettings.SettingsFile = Path.Combine(_work, "test.settings");
         }
 
-        public void Dispose()
+        public virtual void Dispose()
         {
             if (_oldIni != null)
                 File.WriteAllText(IniPath, _oldIni);
             else if (File.Exists(IniPath))
                 File.Delete(IniPath);
             Directory.Delete(_work, true);
+        }
+
+        /// <summary>PSwin4.ini naming the example SIF, the template folder and the function.</summary>
+        protected static void WriteIni(string templates, string function)
+        {
+            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
+            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
+                Path.Combine(Dir, "Example.sif"), templates, function));
+        }
+    }
+
+    /// <summary>
+    /// Starts the program through Program.Main as the host starts it (PSwin4.ini naming the example
+    /// SIF and a scratch copy of the default template folder) and drives it through its ribbon items,
+    /// answering its dialogs from a queue.
+    /// </summary>
+    public abstract class ProgramHarness : ProgramScratch
+    {
+        protected const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
+
+        protected readonly Queue<Action<Form>> _answers = new Queue<Action<Form>>();
+        protected readonly List<string> _shown = new List<string>();  // caption and text of every dialog shown
+
+        protected ProgramHarness(string name) : base(name)
+        {
         }
 
         protected static IEnumerable<Control> All(Control c)
@@ -106,9 +127,7 @@ namespace ProjectSpecPrint.Tests
         /// </summary>
         protected void Run(string function, Action<MainForm> script, bool dropChanges = false)
         {
-            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
-            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
-                Path.Combine(Dir, "Example.sif"), _work, function));
+            WriteIni(_work, function);
             Exception error = null;
             bool ran = false;
             Thread ui = new Thread(() =>

@@ -19,29 +19,13 @@ namespace ProjectSpecPrint.Tests
     /// Starts the program through Program.Main as the host would (PSwin4.ini in the common
     /// application-data folder), looks at the window it opens, and closes it.
     /// </summary>
-    public class ProgramStartTests : IDisposable
+    public class ProgramStartTests : ProgramScratch
     {
-        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
         static readonly string Templates = Path.Combine(Dir, "templates");
         static readonly string Template = Path.Combine(Templates, "Standard.xml");
-        static readonly string IniPath = Path.Combine(Path.Combine(
-            Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "PSwin4.ini");
-        readonly string _oldIni;
-        readonly string _settings = Path.Combine(Path.GetTempPath(), "psp-test-" + Guid.NewGuid().ToString("N") + ".settings");
 
-        public ProgramStartTests()
+        public ProgramStartTests() : base("psp-test-")
         {
-            _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
-            AppSettings.SettingsFile = _settings;
-        }
-
-        public void Dispose()
-        {
-            if (_oldIni != null)
-                File.WriteAllText(IniPath, _oldIni);
-            else if (File.Exists(IniPath))
-                File.Delete(IniPath);
-            File.Delete(_settings);
         }
 
         static T Get<T>(object o, string field)
@@ -61,9 +45,7 @@ namespace ProjectSpecPrint.Tests
         /// </summary>
         static string Start<T>(string function, Action<T> inspect) where T : Form
         {
-            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
-            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
-                Path.Combine(Dir, "Example.sif"), Templates, function));
+            WriteIni(Templates, function);
             Exception error = null;
             bool seen = false;
             string db = null;

@@ -15,37 +15,26 @@ namespace ProjectSpecPrint.Tests
     /// The template picker's jobs: the program is started with function 1 on a copy of the default
     /// templates, and a script of steps drives the windows it shows, one step at a time.
     /// </summary>
-    public class StartFormTests : IDisposable
+    public class StartFormTests : ProgramScratch
     {
-        static readonly string Dir = AppDomain.CurrentDomain.BaseDirectory;
-        static readonly string IniPath = Path.Combine(Path.Combine(
-            Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "PSwin4.ini");
-        readonly string _oldIni;
-        readonly string _work = Path.Combine(Path.GetTempPath(), "psp-start-" + Guid.NewGuid().ToString("N"));
         readonly string _templates, _template;
         static readonly string Desktop = Environment.GetFolderPath(Environment.SpecialFolder.Desktop);
         readonly string _desktop;
 
-        public StartFormTests()
+        public StartFormTests() : base("psp-start-")
         {
-            _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
             _templates = Path.Combine(_work, "templates");
             Directory.CreateDirectory(_templates);
             _template = Path.Combine(_templates, "Standard.xml");
             File.Copy(Path.Combine(Dir, "templates", "Standard.xml"), _template);
-            AppSettings.SettingsFile = Path.Combine(_work, "test.settings");
             // Mono's file dialog falls back to the Desktop, and says so when there is none (as in a fresh home)
             if (!Directory.Exists(Desktop))
                 Directory.CreateDirectory(_desktop = Desktop);
         }
 
-        public void Dispose()
+        public override void Dispose()
         {
-            if (_oldIni != null)
-                File.WriteAllText(IniPath, _oldIni);
-            else if (File.Exists(IniPath))
-                File.Delete(IniPath);
-            Directory.Delete(_work, true);
+            base.Dispose();
             if (_desktop != null)
                 Directory.Delete(_desktop);
         }
@@ -108,9 +97,7 @@ namespace ProjectSpecPrint.Tests
         /// </summary>
         void Run(params Step[] steps)
         {
-            Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
-            File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction=1\r\n",
-                Path.Combine(Dir, "Example.sif"), _templates));
+            WriteIni(_templates, "1");
             Exception error = null;
             int next = 0, ticks = 0, stable = 0;
             Form last = null;
