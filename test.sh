@@ -21,7 +21,8 @@ for proj in stubs/C1/C1.csproj "${tests[@]}"; do
   dotnet build -c Release -nologo -v q "$proj" || { echo "build failed: $proj"; exit 1; }
 done
 
-# Tests get their own home (HKCU registry, settings) and machine registry, as a fresh Windows host would.
+# Tests get their own home (HKCU registry, settings) and machine registry, as a fresh Windows host would,
+# and stubs/bin on PATH for the Windows programs the tools start.
 scratch=$(mktemp -d)
 mkdir -p "$scratch/Desktop"  # Mono's file dialogs start there, and refuse a home without one
 # The runner runs from a copy whose config keeps the process alive when a thread of Mono's own
@@ -32,7 +33,7 @@ runner="$scratch/runner/xunit.console.exe"
 passed=0; failed=0; status=0
 for proj in "${tests[@]}"; do
   dll="$(dirname "$proj")/bin/Release/net48/$(basename "${proj%.*}").dll"
-  out=$(HOME="$scratch" MONO_REGISTRY_PATH="$scratch/machine" MONO_IOMAP=all \
+  out=$(HOME="$scratch" PATH="$PWD/stubs/bin:$PATH" MONO_REGISTRY_PATH="$scratch/machine" MONO_IOMAP=all \
         timeout 1200 xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
   rc=$?
   echo "$out"

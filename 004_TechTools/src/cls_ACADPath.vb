@@ -103,7 +103,7 @@ Public Class cls_ACADPath
     ''' releases, and registers the plug-in for loading.
     ''' </summary>
     Public Shared Function AddSearchPath() As Integer
-        Dim inidirectory As String = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\ProjectMatrix\PSSymbolsPointer.ini"
+        Dim inidirectory As String = path_progdata & "\LanleVel\PSSymbolsPointer.ini"
 
         ' ReadINI returns "" when a section is missing, and the checks further down treat "" as
         ' not installed.

@@ -3,7 +3,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub Start_ShowsIniValuesLicencesAndMachineState()
-        Dim root = NewRoot()
+        NewRoot()
         WritePrivateProfileString("PSCatalogsInstalledINI", "Path", "C:\Cats", path_progdata & "\LanleVel\PSInstalledPointer.ini")
         WritePrivateProfileString("LanbenexSymbols", "Path", "C:\OldSyms", path_windir & "\PSSymbolsPointer.ini")
         Touch(path_notify & "\betalocal.test")
@@ -23,7 +23,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub IniPointers_DefaultWritesBothCopies_ClearedRBoxDeletesItsSection()
-        Dim root = NewRoot()
+        NewRoot()
         Dim newIni = path_progdata & "\LanleVel\PSSymbolsPointer.ini"
         WritePrivateProfileString("ProgramFiles2018", "Path", "C:\R22", newIni)
         Using frm = ShowForm()
@@ -42,7 +42,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub BuildIni_NumbersFoldersAddsSuffixMapsSymbolNamesAndSkipsSevenCharacterFolders()
-        Dim root = NewRoot()
+        NewRoot()
         Dim setup = Sub(folder As String, name As String)
                         Dim f = path_cat & "\" & folder & "\CATSETUP.INI"
                         WritePrivateProfileString("Manufacturers", "1", name, f)
@@ -74,7 +74,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub BetaButtons_SwitchTheMarkerFiles()
-        Dim root = NewRoot()
+        NewRoot()
         Dim beta = path_notify & "\beta.test", local = path_notify & "\betalocal.test"
         Using frm = ShowForm()
             frm.rdoBeta.PerformClick()
@@ -89,7 +89,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub DeleteRsa_RemovesTheFolder()
-        Dim root = NewRoot()
+        NewRoot()
         Touch(path_rsa & "\MachineKeys\key")
         Using frm = ShowForm()
             frm.btnDelRSA.PerformClick()
@@ -99,7 +99,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub LicenceGrid_RemoveDeletesTheFile_AddIsRefused()
-        Dim root = NewRoot()
+        NewRoot()
         Touch(path_spec_code)
         Using frm = ShowForm()
             Assert.Equal("Remove", frm.DataGridView1.Rows(0).Cells(3).Value)
@@ -114,7 +114,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub SoftwareFileChecker_ListsEachFile_FailingRowsMaroon()
-        Dim root = NewRoot()
+        NewRoot()
         Touch(path_pswin4)
         Using frm = ShowForm()
             frm.TabControl1.SelectedTab = frm.TabPage3
@@ -131,7 +131,7 @@ Public Class FrmMainTests
 
     <Fact>
     Public Sub DataPermissionChecker_ScansCatalogSupportAndSymbolFiles()
-        Dim root = NewRoot()
+        NewRoot()
         Touch(path_cadcat & "\ACME\ACME.cat")
         Touch(path_mfgsup & "\acme.mfg")
         Touch(path_syms & "\acme.dwg")
@@ -150,37 +150,49 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub AddAutoCadPaths_AddsPsPlaceOnceTrustedPathsAndLoader_PanelPathsChangeNothing()
-        Dim root = NewRoot()
-        Dim entry = "SOFTWARE\Autodesk\AutoCAD\R20.0\ACAD-E001:409"
-        Dim ini = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\ProjectMatrix\PSSymbolsPointer.ini"
-        Try
-            WritePrivateProfileString("ProgramFiles2015", "PATH", "C:\PM\2015\", ini)
-            WritePrivateProfileString("ProgramFiles2013", "PATH", "C:\PM\2013\", ini)
-            Registry.LocalMachine.CreateSubKey(entry).Close()
-            Using general = Registry.CurrentUser.CreateSubKey(entry & "\Profiles\<<Unnamed Profile>>\General"),
-                  variables = Registry.CurrentUser.CreateSubKey(entry & "\Profiles\<<Unnamed Profile>>\Variables")
+    Public Sub AddAutoCadPaths_FromTheFormsPointers_AddsFoldersTrustedPathsAndLoaderOnce_PanelPathsChangeNothing()
+        NewRoot()
+        Dim r20 = "SOFTWARE\Autodesk\AutoCAD\R20.0\ACAD-E001:409", r22 = "SOFTWARE\Autodesk\AutoCAD\R22.0\ACAD-1001:409"
+        Dim profiles = {r20 & "\Profiles\<<Unnamed Profile>>", r20 & "\Profiles\Second", r22 & "\Profiles\<<Unnamed Profile>>"}
+        For Each profile In profiles
+            Registry.LocalMachine.CreateSubKey(profile.Remove(profile.IndexOf("\Profiles"))).Close()
+            Using general = Registry.CurrentUser.CreateSubKey(profile & "\General"), variables = Registry.CurrentUser.CreateSubKey(profile & "\Variables")
                 general.SetValue("ACAD", "C:\Support;")
                 variables.SetValue("TRUSTEDPATHS", "C:\Trusted")
             End Using
-            Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.OK)
-                frm.btnAddPaths.PerformClick()
-                frm.btnAddPaths.PerformClick()
-                frm.btnAddPanel.PerformClick()
-                Assert.Equal(3, answer.Count)
-            End Using
-            ' Read the keys under the names the program opens them by: Mono keeps one handle a name.
-            Dim profiles = entry.Replace("\", "\\") & "\\Profiles\\<<Unnamed Profile>>\\"
-            Assert.Equal("C:\Support;C:\PM\2015;", Registry.CurrentUser.OpenSubKey(profiles & "General").GetValue("ACAD"))
-            ' Mono's Path.GetDirectoryName answers with "/" separators.
-            Assert.Equal("C:\Trusted;C:\PM\...", Registry.CurrentUser.OpenSubKey(profiles & "Variables").GetValue("TRUSTEDPATHS").Replace("/", "\"))
-            Dim app = Registry.CurrentUser.OpenSubKey(entry.Replace("\", "\\") & "\\Applications\\PSPlace")
-            Assert.Equal("PSPLACE", app.GetValue("DESCRIPTION"))
-            Assert.Equal(2, app.GetValue("LOADCTRLS"))
-            Assert.Equal("C:\PM\2015\PSPlace20x64.arx", app.GetValue("LOADER"))
-        Finally
-            IO.File.Delete(ini)
-        End Try
+        Next
+        Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.OK)
+            frm.btnR20Default.PerformClick()
+            frm.btnR22Default.PerformClick()
+            frm.btnAddPaths.PerformClick()
+            frm.btnAddPaths.PerformClick()
+            frm.btnAddPanel.PerformClick()
+            Assert.Equal(3, answer.Count)
+        End Using
+        ' Read the keys under the names the program opens them by: Mono keeps one handle a name.
+        Dim key = Function(name As String) Registry.CurrentUser.OpenSubKey(name.Replace("\", "\\"))
+        Dim symbols = path_progfiles86 & "\LanleVel\ProjectSymbols\"
+        For Each profile In profiles
+            Dim release = If(profile.StartsWith(r20), "R20", "R22")
+            Assert.Equal("C:\Support;" & symbols & release & ";", key(profile & "\General").GetValue("ACAD"))
+            ' Only R20 gets trusted paths; Mono's Path.GetDirectoryName answers with "/" separators.
+            Assert.Equal(If(release = "R20", "C:\Trusted;" & path_progfiles86 & "\LanleVel\...", "C:\Trusted").Replace("/", "\"),
+                         key(profile & "\Variables").GetValue("TRUSTEDPATHS").Replace("/", "\"))
+        Next
+        Dim app = key(r20 & "\Applications\PSPlace")
+        Assert.Equal("PSPLACE", app.GetValue("DESCRIPTION"))
+        Assert.Equal(2, app.GetValue("LOADCTRLS"))
+        Assert.Equal(symbols & "R20\PSPlace20x64.arx", app.GetValue("LOADER"))
+        Assert.Equal(symbols & "R22\PSPlace22x64.arx", key(r22 & "\Applications\PSPlace").GetValue("LOADER"))
+    End Sub
+
+    <Fact>
+    Public Sub UacButton_StartsTheSettingsProgram_FormStaysOpen()
+        NewRoot()
+        Using frm = ShowForm()
+            frm.btnUAC.PerformClick()
+            Assert.True(frm.Visible)
+        End Using
     End Sub
 
 End Class
