@@ -46,7 +46,7 @@ namespace ProjectSpecPrint.Tests
         {
             _answers.Enqueue(d =>
             {
-                ((Forms.ScriptEditorForm)d).Expression = expression;
+                All(d).OfType<TextBox>().Single().Text = expression;
                 All(d).OfType<Button>().First(b => b.Text == "OK").PerformClick();
             });
         }

@@ -12,8 +12,8 @@ using Xunit;
 namespace ProjectSpecPrint.Tests
 {
     /// <summary>
-    /// What every start of the program in a test needs: a scratch folder holding the settings file,
-    /// and PSwin4.ini written as the host writes it and put back as it was afterwards.
+    /// What every start of the program in a test needs: a scratch folder, no settings file left from
+    /// another test, and PSwin4.ini written as the host writes it and put back as it was afterwards.
     /// </summary>
     public abstract class ProgramScratch : IDisposable
     {
@@ -29,7 +29,8 @@ namespace ProjectSpecPrint.Tests
             _work = Path.Combine(Path.GetTempPath(), name + Guid.NewGuid().ToString("N"));
             _oldIni = File.Exists(IniPath) ? File.ReadAllText(IniPath) : null;
             Directory.CreateDirectory(_work);
-            AppSettings.SettingsFile = Path.Combine(_work, "test.settings");
+            if (File.Exists(AppSettings.SettingsFile))
+                File.Delete(AppSettings.SettingsFile);
         }
 
         public virtual void Dispose()

@@ -312,7 +312,7 @@ namespace ProjectSpecPrint.Tests
                 On<StartForm>("not twice", f => Assert.Equal(1, Get<ListView>(f, "lstUserTemplate").Items.Count)),
                 OpenTemplate(empty), Answer(empty), Message("Cannot find any reports in '" + empty + "'"),
                 Cancel());
-            Assert.Equal(new[] { mine }, AppSettings.LoadList(AppGlobal.userTemplates).Cast<string>());
+            Assert.Equal(new[] { mine }, AppSettings.LoadList("userTemplate").Cast<string>());
         }
 
         [Fact]
@@ -320,7 +320,7 @@ namespace ProjectSpecPrint.Tests
         {
             string mine = Path.Combine(_work, "Mine.xml");
             File.Copy(_template, mine);
-            AppSettings.SaveList(AppGlobal.userTemplates, new ArrayList { mine }, false);
+            AppSettings.SaveList("userTemplate", new ArrayList { mine }, false);
             Run(Tab(1), On<StartForm>("delete", f =>
                 {
                     ListView templates = Get<ListView>(f, "lstUserTemplate");
@@ -332,7 +332,7 @@ namespace ProjectSpecPrint.Tests
                     Assert.Empty(templates.Items);
                 }),
                 Cancel());
-            Assert.Empty(AppSettings.LoadList(AppGlobal.userTemplates));
+            Assert.Empty(AppSettings.LoadList("userTemplate"));
         }
 
         [Fact]
@@ -344,7 +344,7 @@ namespace ProjectSpecPrint.Tests
             foreach (string f in new[] { mine, other })
                 File.Copy(_template, f);
             File.WriteAllText(standard, File.ReadAllText(_template).Replace("Price Report", "Changed Report"));
-            AppSettings.SaveList(AppGlobal.userTemplates, new ArrayList { other }, false);
+            AppSettings.SaveList("userTemplate", new ArrayList { other }, false);
             string kept = File.ReadAllText(_template);
             // Other, listed at the start, is the selected one; then Mine is added (and selected), then the
             // user's own Standard.xml, which must not overwrite the default one

@@ -15,28 +15,25 @@ namespace C1.C1Preview.Export
     public class ExportProvider
     {
         readonly Func<Exporter> _create;
-        internal ExportProvider(FileFormatEnum format, string name, string ext, Func<Exporter> create)
+        internal ExportProvider(FileFormatEnum format, Func<Exporter> create)
         {
-            C1ReportFileFormat = format; FormatName = name; DefaultExtension = ext; _create = create;
+            C1ReportFileFormat = format; _create = create;
         }
         public FileFormatEnum C1ReportFileFormat { get; private set; }
-        public string FormatName { get; private set; }
-        public string DefaultExtension { get; private set; }
         public Exporter NewExporter() { return _create(); }
-        public override string ToString() { return FormatName; }
     }
 
     public static class ExportProviders
     {
         static readonly List<ExportProvider> s_list = new List<ExportProvider>
         {
-            new ExportProvider(FileFormatEnum.HTML, "HTML", "html", () => new HtmlExporter(false)),
-            new ExportProvider(FileFormatEnum.HTMLPaged, "Paged HTML", "html", () => new HtmlExporter(true)),
-            new ExportProvider(FileFormatEnum.HTMLDrillDown, "Drill-down HTML", "html", () => new HtmlExporter(false)),
-            new ExportProvider(FileFormatEnum.Text, "Text", "txt", () => new TextExporter(false)),
-            new ExportProvider(FileFormatEnum.TextPaged, "Paged text", "txt", () => new TextExporter(true)),
-            new ExportProvider(FileFormatEnum.TIFF, "TIFF", "tif", () => new TiffExporter()),
-            new ExportProvider(FileFormatEnum.PDF, "PDF", "pdf", () => new PdfExporter()),
+            new ExportProvider(FileFormatEnum.HTML, () => new HtmlExporter(false)),
+            new ExportProvider(FileFormatEnum.HTMLPaged, () => new HtmlExporter(true)),
+            new ExportProvider(FileFormatEnum.HTMLDrillDown, () => new HtmlExporter(false)),
+            new ExportProvider(FileFormatEnum.Text, () => new TextExporter(false)),
+            new ExportProvider(FileFormatEnum.TextPaged, () => new TextExporter(true)),
+            new ExportProvider(FileFormatEnum.TIFF, () => new TiffExporter()),
+            new ExportProvider(FileFormatEnum.PDF, () => new PdfExporter()),
         };
         public static IList<ExportProvider> RegisteredProviders { get { return s_list.AsReadOnly(); } }
     }

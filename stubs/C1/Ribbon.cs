@@ -63,7 +63,7 @@ namespace C1.Win.C1Ribbon
         internal static readonly ToolTip Tip = new ToolTip();
         string _name = "", _text = "", _toolTip;
         bool _enabled = true, _visible = true;
-        Image _small, _large;
+        Image _small;
         Control _control;
 
         public string Name { get { return _name; } set { _name = value ?? ""; } }
@@ -73,7 +73,6 @@ namespace C1.Win.C1Ribbon
         public string ToolTip { get { return _toolTip; } set { _toolTip = value; Sync(); } }
         public virtual string Text { get { return _text; } set { _text = value ?? ""; Sync(); } }
         public Image SmallImage { get { return _small; } set { _small = value; Sync(); } }
-        public Image LargeImage { get { return _large; } set { _large = value; Sync(); } }
         [Browsable(false)] public RibbonItem Parent { get; internal set; }
 
         public event EventHandler Click;
@@ -189,7 +188,6 @@ namespace C1.Win.C1Ribbon
     {
         public RibbonButton() { }
         public RibbonButton(string text) { Text = text; }
-        public RibbonButton(string text, Image smallImage) { Text = text; SmallImage = smallImage; }
         public Keys ShortcutKeys { get; set; }
         protected override Control CreateControl()
         {
@@ -209,8 +207,7 @@ namespace C1.Win.C1Ribbon
     {
         bool _pressed;
         /// <summary>Whether the button is down; a click flips it, then raises Click.</summary>
-        [DefaultValue(false)] public bool Pressed { get { return _pressed; } set { _pressed = value; Sync(); PressedChanged?.Invoke(this, EventArgs.Empty); } }
-        public event EventHandler PressedChanged;
+        [DefaultValue(false)] public bool Pressed { get { return _pressed; } set { _pressed = value; Sync(); } }
         protected override Control CreateControl()
         {
             var b = new CheckBox { Appearance = Appearance.Button, AutoSize = true, FlatStyle = FlatStyle.Flat, Margin = new Padding(1), MinimumSize = new Size(22, 22), TextImageRelation = TextImageRelation.ImageBeforeText, AutoCheck = false, UseMnemonic = false };
@@ -226,7 +223,6 @@ namespace C1.Win.C1Ribbon
             mi.Checked = _pressed;
             return mi;
         }
-        protected override void OnClick(EventArgs e) { base.OnClick(e); }
     }
 
     public class RibbonSeparator : RibbonItem
@@ -241,14 +237,11 @@ namespace C1.Win.C1Ribbon
         protected override void SyncControl(Control c) { c.Text = Text; ((Label)c).Image = SmallImage != null && SmallImage.Width > 2 ? SmallImage : null; }
     }
 
-    /// <summary>Base of the items with a caption label and a text area.</summary>
+    /// <summary>Base of the items with a text area.</summary>
     public abstract class RibbonTextItem : RibbonItem
     {
-        string _label = "";
         int _width;
         protected RibbonTextItem(int width) { _width = width; }
-        /// <summary>A caption shown before the text area.</summary>
-        public string Label { get { return _label; } set { _label = value ?? ""; Sync(); } }
         public int TextAreaWidth { get { return _width; } set { _width = value; Sync(); } }
         /// <summary>Raised when the user commits a change (Enter, a pick from the list, or leaving a changed box).</summary>
         public event EventHandler ChangeCommitted;
@@ -259,8 +252,6 @@ namespace C1.Win.C1Ribbon
         protected Control Wrap(Control box)
         {
             var p = new Panel { Size = new Size(_width, 24), Margin = new Padding(1) };
-            var l = new Label { AutoSize = true, Location = new Point(0, 5), UseMnemonic = false };
-            p.Controls.Add(l);
             p.Controls.Add(box);
             box.KeyDown += (s, e) => { if (e.KeyCode == Keys.Enter) { e.SuppressKeyPress = true; Commit(box.Text); } };
             box.Leave += (s, e) => { if (box.Text != Committed) Commit(box.Text); };
@@ -280,12 +271,9 @@ namespace C1.Win.C1Ribbon
             Syncing = true;
             try
             {
-                var l = (Label)c.Controls[0];
-                Control box = c.Controls[1];
-                l.Text = _label;
-                int lw = _label.Length == 0 ? 0 : l.PreferredWidth + 2;
-                box.SetBounds(lw, 1, _width, box.Height);
-                c.Size = new Size(lw + _width, 24);
+                Control box = c.Controls[0];
+                box.SetBounds(0, 1, _width, box.Height);
+                c.Size = new Size(_width, 24);
                 if (box.Text != Text) box.Text = Text;
                 Committed = Text;
             }
@@ -316,7 +304,7 @@ namespace C1.Win.C1Ribbon
         }
         protected override void SyncControl(Control c)
         {
-            var cb = (ComboBox)c.Controls[1];
+            var cb = (ComboBox)c.Controls[0];
             string[] texts = Items.Select(i => i.Text).ToArray();
             if (!texts.SequenceEqual(cb.Items.Cast<object>().Select(o => o.ToString())))
             {
@@ -342,12 +330,9 @@ namespace C1.Win.C1Ribbon
                 value = Math.Max(_min, Math.Min(_max, value));
                 if (value == _value) return;
                 _value = value; Sync();
-                ValueChanged?.Invoke(this, EventArgs.Empty);
             }
         }
         public int Width { get { return _width; } set { _width = value; Sync(); } }
-        /// <summary>Raised on every change of Value, by the user or the program.</summary>
-        public event EventHandler ValueChanged;
         /// <summary>Raised when the user moves the slider.</summary>
         public event EventHandler ChangeCommitted;
         protected override Control CreateControl()
@@ -633,8 +618,6 @@ namespace C1.Win.C1Ribbon
         public RibbonBottomToolBar BottomToolBarHolder { get { return _bottomBar; } set { _bottomBar = Adopt(value); if (value != null) value.Ribbon = this; } }
         T Adopt<T>(T item) where T : RibbonItem { if (item != null) item.Parent = _root; Relayout(); return item; }
 
-        public event EventHandler SelectedTabChanged;
-
         /// <summary>The tab whose groups are shown (an invisible tab is not shown: the first visible one is).</summary>
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public RibbonTab SelectedTab
@@ -646,7 +629,6 @@ namespace C1.Win.C1Ribbon
                 _selected = value;
                 foreach (RibbonTab t in Tabs) t.Sync();
                 Relayout();
-                SelectedTabChanged?.Invoke(this, EventArgs.Empty);
             }
         }
 

@@ -10,7 +10,6 @@ namespace LanleVel.Host
 	public static class SpecPrintHost
 	{
 		static int _closedCount;
-		static string _logFile;
 
 		/// <summary>
 		/// How many close notices arrived in this process.
@@ -21,20 +20,11 @@ namespace LanleVel.Host
 		}
 
 		/// <summary>
-		/// The file each notice is appended to; by default SpecPrintHost.log beside PSwin4.ini
-		/// (CommonApplicationData\LanleVel). Null or empty writes no file.
+		/// The file each notice is appended to: SpecPrintHost.log beside PSwin4.ini
+		/// (CommonApplicationData\LanleVel).
 		/// </summary>
-		public static string LogFile
-		{
-			get
-			{
-				if (_logFile == null)
-					_logFile = Path.Combine(Path.Combine(
-						Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "SpecPrintHost.log");
-				return _logFile;
-			}
-			set { _logFile = value; }
-		}
+		static readonly string LogFile = Path.Combine(Path.Combine(
+			Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "LanleVel"), "SpecPrintHost.log");
 
 		/// <summary>
 		/// Receives SpecPrint's notice that its window closed.
@@ -44,9 +34,8 @@ namespace LanleVel.Host
 			_closedCount++;
 			try
 			{
-				if (!string.IsNullOrEmpty(LogFile))
-					File.AppendAllText(LogFile, string.Format("{0:yyyy-MM-dd HH:mm:ss} SpecPrint closed (Function {1})\n",
-						DateTime.Now, function));
+				File.AppendAllText(LogFile, string.Format("{0:yyyy-MM-dd HH:mm:ss} SpecPrint closed (Function {1})\n",
+					DateTime.Now, function));
 			}
 			catch (IOException)
 			{

@@ -70,7 +70,6 @@ namespace ProjectSpecPrint.Forms
 		public bool ApplyToAll
 		{
 			get { return _applyToAll.Checked; }
-			set { _applyToAll.Checked = value; }
 		}
 
 		/// <summary>

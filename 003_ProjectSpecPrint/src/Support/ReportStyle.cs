@@ -12,13 +12,11 @@ namespace ProjectSpecPrint
 	public class ReportStyle
 	{
 		/// <summary>
-		/// The styles offered, the one for new reports first. Callers skip null entries.
+		/// The style for new reports. Callers skip null entries.
 		/// </summary>
 		public static readonly ReportStyle[] StyleList =
 		{
 			new ReportStyle("Example", "Arial", 16, Color.Navy, Color.White, Color.White, Color.SteelBlue, Color.Black, Color.DimGray, Color.SteelBlue),
-			new ReportStyle("Classic", "Times New Roman", 18, Color.Black, Color.White, Color.Black, Color.Gainsboro, Color.Black, Color.Black, Color.Black),
-			new ReportStyle("Plain", "Tahoma", 14, Color.Black, Color.White, Color.Black, Color.White, Color.Black, Color.Gray, Color.Gray),
 		};
 
 		readonly string _fontName;

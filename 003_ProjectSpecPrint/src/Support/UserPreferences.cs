@@ -140,12 +140,6 @@ namespace ProjectSpecPrint
 			set { _owner._scriptEditorFont = value; }
 		}
 
-		public string DefaultStyleName
-		{
-			get { return _owner._defaultStyleName; }
-			set { _owner._defaultStyleName = value; }
-		}
-
 		#endregion
 
 		#region property grid

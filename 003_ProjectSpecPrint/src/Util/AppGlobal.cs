@@ -9,9 +9,6 @@ namespace ProjectSpecPrint.Util
 		// names of the lists kept by AppSettings
 		public const string recentFiles = "recentfiles";               // template files opened lately
 		public const string recentReports = "recentreports";           // "template*report" entries
-		public const string userTemplates = "userTemplate";            // StartForm's user templates
-		public const string recentConnections = "recentconnections";   // data connections
-		public const string customFields = "customfields";             // "assembly;class" entries
 
 		/// <summary>
 		/// Name of the item line number field; the item scripts refer to it by this name.

@@ -25,25 +25,11 @@ namespace ProjectSpecPrint.Util
 		/// </summary>
 		public static bool changedList;
 
-		static string _settingsFile;
-
 		/// <summary>
-		/// Full path of the settings file (settable, e.g. for tests).
+		/// Full path of the settings file.
 		/// </summary>
-		public static string SettingsFile
-		{
-			get
-			{
-				if (_settingsFile == null)
-				{
-					string folder = Path.Combine(Path.Combine(
-						Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "LanleVel"), "ProjectSpecPrint");
-					_settingsFile = Path.Combine(folder, "ProjectSpecPrint.settings");
-				}
-				return _settingsFile;
-			}
-			set { _settingsFile = value; }
-		}
+		public static readonly string SettingsFile = Path.Combine(Path.Combine(Path.Combine(
+			Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "LanleVel"), "ProjectSpecPrint"), "ProjectSpecPrint.settings");
 
 		#region lists
 

@@ -49,17 +49,11 @@ namespace ProjectSpecPrint.Util
 		}
 
 		/// <summary>
-		/// Loads an image embedded in the program (or, failing that, in the entry assembly).
-		/// Returns null when there is none.
+		/// Loads an image embedded in the program. Returns null when there is none.
 		/// </summary>
 		public static Image LoadResourceImage(string name)
 		{
-			Assembly own = Assembly.GetExecutingAssembly();
-			Image image = LoadResourceImage(own, name);
-			Assembly entry = Assembly.GetEntryAssembly();
-			if (image == null && entry != null && entry != own)
-				image = LoadResourceImage(entry, name);
-			return image;
+			return LoadResourceImage(Assembly.GetExecutingAssembly(), name);
 		}
 
 		/// <summary>

@@ -129,14 +129,6 @@ namespace C1.C1Report
             throw new ArgumentException(string.Format("Report '{0}' not found.", reportName));
         }
 
-        /// <summary>Loads the first report of an XML file, or the one named.</summary>
-        public void Load(string fileName, string reportName)
-        {
-            var doc = new XmlDocument();
-            doc.Load(fileName);
-            Load(doc, reportName ?? GetReportInfo(doc)?[0]);
-        }
-
         /// <summary>Writes this report as one &lt;Report&gt; element. Images are always embedded (as PNG);
         /// picture file paths stay paths.</summary>
         public void Save(XmlWriter w, bool embedImages, bool unused)

@@ -81,12 +81,8 @@ namespace C1.C1Report.Design
 
 namespace C1.C1Report.Util
 {
-    /// <summary>Converts between twips and inches.</summary>
-    public static class Units
-    {
-        public static double TwipsToInches(double twips) { return twips / 1440; }
-        public static double InchesToTwips(double inches) { return inches * 1440; }
-    }
+    /// <summary>Only so that the namespace exists: the program imports it and uses nothing from it.</summary>
+    static class Units { }
 }
 
 namespace C1.C1Report.CustomFields

@@ -12,8 +12,8 @@ namespace C1.C1Report
     public enum BarCodeEnum { None, Code39 }
     public enum BorderStyleEnum { Transparent, Solid, Dash, Dot }
     public enum LineSlantEnum { NoSlant, Slash, Backslash }
-    public enum ForcePageBreakEnum { None, Before, After, BeforeAndAfter, jbForcePageBreakNone = None }
-    public enum AnchorEnum { None, Right, Bottom, RightAndBottom }
+    public enum ForcePageBreakEnum { None, After, BeforeAndAfter, jbForcePageBreakNone = None }
+    public enum AnchorEnum { None }
     /// <summary>How a picture sits in its box; ScaleToFitMaintainAspect fits it keeping its aspect.</summary>
     public enum PictureAlignEnum
     {
@@ -36,5 +36,5 @@ namespace C1.C1Report
 namespace C1.Framework
 {
     /// <summary>Which dimension of an element follows its container.</summary>
-    public enum AutoSizeElement { None, Width, Height, Both }
+    public enum AutoSizeElement { Width }
 }
