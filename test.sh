@@ -6,7 +6,7 @@ set -u
 cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive
 need=""
-for p in mono-runtime libmono-system-windows-forms4.0-cil mono-devel xvfb xauth cups printer-driver-cups-pdf; do
+for p in mono-runtime libmono-system-windows-forms4.0-cil mono-devel xvfb xauth libxtst6 cups printer-driver-cups-pdf; do
   dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then

@@ -35,38 +35,21 @@ namespace ProjectSpecPrint
 		/// </summary>
 		private void DoDeleteFields()
 		{
-			string scr = _designer.Report.Sections.Detail.OnPrint;
-			if (scr != null)
+			string scr;
+			foreach (Field f in this._designer.SelectedFields)
 			{
-				// Both fragments are looked up first so the selection is only walked when one of
-				// them is present.
-				int cidx = scr.IndexOf(script_Complete, 0);
-
-				int iidx = scr.IndexOf(script_Image, 0);
-				if (cidx >= 0 || iidx >= 0)
-				{
-					foreach (Field f in this._designer.SelectedFields)
-					{
-						if (f.Name == _Complete)
-						{
-							// String.Replace removes every occurrence, so a fragment that appears
-							// more than once is cleared in one pass.
-							scr = scr.Replace(script_Complete, "");
-						}
-						else
-						{
-							if (f.Name == _BoundPictureField)
-								scr = scr.Replace(script_Image, "");
-						}
-					}
-					_designer.Report.Sections.Detail.OnPrint = scr;
-				}
+				// A picture's fragment is in the OnPrint of the section the field was placed in.
+				// String.Replace removes every occurrence, so a fragment that appears more than
+				// once is cleared in one pass.
+				Section sec = _designer.Report.Sections[f.Section];
+				if (sec.OnPrint != null && (f.Name == _Complete || f.Name == _BoundPictureField))
+					sec.OnPrint = sec.OnPrint.Replace(f.Name == _Complete ? script_Complete : script_Image, "");
 			}
 			
 			//Set OnFormat Header//
-			string scrH = _designer.Report.Sections.Header.OnFormat;
-			string scrD = _designer.Report.Sections.Detail.OnFormat;
-			if (scrH != null || scrD != null)
+			string scrH = _designer.Report.Sections.Header.OnFormat ?? "";
+			string scrD = _designer.Report.Sections.Detail.OnFormat ?? "";
+			if (scrH.Length > 0 || scrD.Length > 0)
 			{
 				// The item line number has two fragments, one in the header OnFormat and one in
 				// the detail OnFormat. Both are removed together when that field is selected.
@@ -991,7 +974,7 @@ namespace ProjectSpecPrint
 
 			// drag a report within the list
 			if (GetReportDataPresent(e.Data))
-				PasteDataObject(e.Data);
+				PasteDataObject(e.Data, _dragSource && e.Effect == DragDropEffects.Move);
 		}
 
 		private void _reportList_DragOver(object sender, DragEventArgs e)

@@ -732,6 +732,7 @@ namespace ProjectSpecPrint
             _designer.Refresh();
             if (bSelect)
             {
+                _dirty = true;
                 _designer.SelectedFields = new Field[] { fld };
             }
             this._designer.AlignSelectedFields(AlignOperationEnum.AlignSameTop);

@@ -1058,7 +1058,7 @@ namespace ProjectSpecPrint
             }
         }
 
-        private bool PasteDataObject(IDataObject obj)
+        private bool PasteDataObject(IDataObject obj, bool move = false)
         {
             string rt = obj.GetData(_cfReport.Name) as string;
             if (rt == null)
@@ -1069,7 +1069,7 @@ namespace ProjectSpecPrint
             // use a temporary report so the events get wired correctly
             C1Report rpt = new C1Report();
             rpt.ReportDefinition = rt;
-            if (!this._dragSource)
+            if (!move)
             {
                 // pasting/dropping a used report: adjust report name
                 EnsureUniqueName(rpt);

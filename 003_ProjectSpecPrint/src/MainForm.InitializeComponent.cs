@@ -125,7 +125,7 @@ namespace ProjectSpecPrint
         internal enum ActionTypeEnum
         {
             // application menu
-            New, Open, Save, SaveAs, Import, Export, Close, ReportInfo, Options, HelpContents, About, Exit, SaveAndExit, CancelAndExit,
+            New, Open, Save, SaveAs, Close, ReportInfo, Options, HelpContents, About, Exit, SaveAndExit, CancelAndExit,
             // home
             CutFields, CopyFields, PasteFields, DeleteFields, Undo, Redo, NewReport, CutReport, CopyReport, PasteReport, DeleteReport,
             FontName, FontSize, FontSizeUp, FontSizeDown, FontBold, FontItalic, FontUnderline, TextColor, FillColor,
@@ -213,6 +213,7 @@ namespace ProjectSpecPrint
             _designer.CreateField += new CreateFieldEventHandler(_designer_CreateField);
             _designer.SelectionChanged += new EventHandler(_designer_SelectionChanged);
             _designer.DragDrop += new DragEventHandler(_designer_DragDrop);
+            _designer.ValueChanged += delegate { SetDirty(); };
             _preview = new C1PreviewPane();
             _preview.Name = "_preview";
             _preview.Dock = DockStyle.Fill;
@@ -402,9 +403,6 @@ namespace ProjectSpecPrint
                 Btn("rbtnOpen", "Open...", ActionTypeEnum.Open, "Open a template file", Keys.Control | Keys.O),
                 Btn("rbtnSave", "Save", ActionTypeEnum.Save, "Save the template", Keys.Control | Keys.S),
                 Btn("rbtnSaveAs", "Save As...", ActionTypeEnum.SaveAs, "Save the template under a new name"),
-                new RibbonSeparator(),
-                Btn("rbtnImport", "Import...", ActionTypeEnum.Import, "Import reports"),
-                Btn("rbtnExport", "Export...", ActionTypeEnum.Export, "Export reports"),
                 new RibbonSeparator(),
                 Btn("rbtnReportInfo", "Report Info...", ActionTypeEnum.ReportInfo, "Edit the report's title, author and subject"),
                 Btn("rbtnOptions", "Options...", ActionTypeEnum.Options, "Designer and application options"),
@@ -807,8 +805,6 @@ namespace ProjectSpecPrint
                 case ActionTypeEnum.Open: DoOpen(); break;
                 case ActionTypeEnum.Save: DoSave(); break;
                 case ActionTypeEnum.SaveAs: DoSaveAs(); break;
-                case ActionTypeEnum.Import: DoImport(); break;
-                case ActionTypeEnum.Export: DoExport(); break;
                 case ActionTypeEnum.Close: DoClose(); break;
                 case ActionTypeEnum.ReportInfo: DoReportInfo(); break;
                 case ActionTypeEnum.Options: DoOptions(); break;
@@ -1098,9 +1094,6 @@ namespace ProjectSpecPrint
             Act(ActionTypeEnum.Open, Designing && !_noFile);
             Act(ActionTypeEnum.Save, hasReports && !_state.PreviewRendering);
             Act(ActionTypeEnum.SaveAs, hasReports && !_state.PreviewRendering && !_noFile);
-            // nothing to import here, and reports are exported from the preview
-            Act(ActionTypeEnum.Import, false);
-            Act(ActionTypeEnum.Export, false);
             Act(ActionTypeEnum.Close, Designing && hasReports && !_noFile);
             Act(ActionTypeEnum.ReportInfo, Designing && _reportList.SelectedItem != null);
             Act(ActionTypeEnum.Options, !_state.PreviewRendering);

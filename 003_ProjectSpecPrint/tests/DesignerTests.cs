@@ -6,6 +6,7 @@ using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
 using C1.C1Report;
@@ -134,6 +135,7 @@ namespace ProjectSpecPrint.Tests
                 Assert.Equal(SectionTypeEnum.Detail, part.Section);
                 Assert.Null(part.Format);
                 Assert.Equal(new[] { part }, f.Designer.SelectedFields);
+                Assert.Contains(" * - [", f.Text);
                 // a money field is currency-formatted
                 Drop(f, "lstCustomerSell", "Sell_Price", SectionTypeEnum.Detail, 200);
                 Assert.Equal("Currency", Field(f, "sifData_Sell_Price1").Format);
@@ -358,6 +360,7 @@ namespace ProjectSpecPrint.Tests
             Run(f =>
             {
                 C1Report r = f.Designer.Report;
+                r.Sections.Header.OnFormat = "n = 0";  // as a template written by hand: no Detail OnFormat
                 Pick(f, SectionTypeEnum.Detail, 100);
                 Click(f, "rbtnCopyFields");
                 Pick(f, SectionTypeEnum.Header, 300, 55);
@@ -383,6 +386,10 @@ namespace ProjectSpecPrint.Tests
                 Click(f, "rbtnItemNumber");
                 Drag(f, SectionTypeEnum.Detail, 350);
                 Click(f, "rbtnDeleteFields");
+                Click(f, "rbtnFieldBoundPicture/Pictures");
+                Drag(f, SectionTypeEnum.Header, 500);
+                Click(f, "rbtnDeleteFields");
+                Assert.DoesNotContain("BoundPictureField", r.Sections.Header.OnPrint);
                 Assert.DoesNotContain("RecordPerPage1", r.OnOpen ?? "");
                 Assert.DoesNotContain("RecordPerPage1", r.Sections.Detail.OnPrint ?? "");
                 Assert.DoesNotContain("CompletePicture", r.Sections.Detail.OnPrint ?? "");
@@ -456,30 +463,60 @@ namespace ProjectSpecPrint.Tests
         }
 
         [Fact]
-        public void ReportList_DraggingAReportOntoAnother_MovesItThere()
+        public void MovingAFieldOrEditingItsTextWithTheMouse_MarksTheTemplateChanged_AndExitSavesIt()
+        {
+            Run("3", f =>
+            {
+                Drag(f, SectionTypeEnum.Detail, 100, 24, 0);
+                Assert.Contains(" * - [", f.Text);
+                Click(f, "rbtnSave");
+                Point p = In(f, SectionTypeEnum.PageHeader, 100, 8);
+                Raise(f.Designer, "OnMouseDoubleClick", new MouseEventArgs(MouseButtons.Left, 2, p.X, p.Y, 0));
+                f.Designer.FieldEditor.Text = "Part No.";
+                Raise(f.Designer.FieldEditor, "OnKeyDown", new KeyEventArgs(Keys.Enter));
+                Assert.Contains(" * - [", f.Text);
+                Answer(DialogResult.Yes);
+                Click(f, "rbtnExit");
+            });
+            Assert.Contains("Part No.", File.ReadAllText(Path.Combine(_work, "Standard.xml")));
+        }
+
+        [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(IntPtr name);
+        [DllImport("libX11.so.6")] static extern int XFlush(IntPtr display);
+        [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr display);
+        [DllImport("libXtst.so.6")] static extern int XTestFakeMotionEvent(IntPtr display, int screen, int x, int y, UIntPtr delay);
+        [DllImport("libXtst.so.6")] static extern int XTestFakeButtonEvent(IntPtr display, uint button, int press, UIntPtr delay);
+
+        /// <summary>The user's mouse, through the X server's test input: press on one item, move onto the other, release (delays in ms).</summary>
+        static void MouseDrag(ListView list, int from, int to)
+        {
+            Point a = list.PointToScreen(list.Items[from].Bounds.Location + new Size(5, 3)), b = list.PointToScreen(list.Items[to].Bounds.Location + new Size(5, 3));
+            IntPtr x = XOpenDisplay(IntPtr.Zero);
+            XTestFakeMotionEvent(x, -1, a.X, a.Y, UIntPtr.Zero);
+            XTestFakeButtonEvent(x, 1, 1, (UIntPtr)100);
+            XTestFakeMotionEvent(x, -1, a.X, a.Y + 6, (UIntPtr)200);
+            XTestFakeMotionEvent(x, -1, b.X, b.Y, (UIntPtr)300);
+            XTestFakeButtonEvent(x, 1, 0, (UIntPtr)500);
+            XFlush(x);
+            for (var t = System.Diagnostics.Stopwatch.StartNew(); t.ElapsedMilliseconds < 2500; Thread.Sleep(10))
+                Application.DoEvents();
+            XCloseDisplay(x);
+        }
+
+        [Fact]
+        public void ReportList_DraggingAReportOntoAnother_MovesItThere_AndACopyGetsANameOfItsOwn()
         {
             Run(f =>
             {
                 ReportList list = Get<ReportList>(f, "_reportList");
-                Rectangle from = list.Items[1].Bounds, to = list.Items[0].Bounds;
-                // Mono raises MouseDown before it selects the pressed item: the drag is still for that item
-                Raise(list, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, from.X + 5, from.Y + 3, 0));
-                list.SelectedIndex = 1;
-                Assert.Equal(1, Get<int>(f, "_downIndex"));
-                // then what MouseMove's DoDragDrop does (Mono holds it in its own loop till the button is up):
-                // the list's DragOver and DragDrop with the program's data on "Line Item Listing", and a move deletes the source
-                ReportItem moved = list.SelectedItem;
-                IDataObject data = (IDataObject)typeof(MainForm).GetMethod("BuildDataObject", Any).Invoke(f, null);
-                Cursor.Position = list.PointToScreen(new Point(to.X + 5, to.Y + 3));
-                typeof(MainForm).GetField("_dragSource", Any).SetValue(f, true);
-                DragEventArgs e = new DragEventArgs(data, 0, Cursor.Position.X, Cursor.Position.Y, DragDropEffects.Copy | DragDropEffects.Move, DragDropEffects.None);
-                Raise(list, "OnDragOver", e);
-                Assert.Equal(DragDropEffects.Move, e.Effect);
-                Raise(list, "OnDragDrop", e);
-                typeof(MainForm).GetField("_dragSource", Any).SetValue(f, false);
-                f.DeleteReport(moved, true);
-                Assert.Equal(new[] { "Price Report", "Line Item Listing" }, list.Items.Cast<object>().Select(o => o.ToString()).ToArray());
+                Func<string[]> names = () => list.Items.Cast<object>().Select(o => o.ToString()).ToArray();
+                MouseDrag(list, 1, 0);
+                Assert.Equal(new[] { "Price Report", "Line Item Listing" }, names());
                 Assert.Equal("Price Report", f.Designer.Report.ReportName);
+                // with the list sorted a drag copies
+                f.SortReportList = true;
+                MouseDrag(list, 1, 0);
+                Assert.Equal(new[] { "Line Item Listing", "Price Report", "Price Report 1" }, names());
             });
         }
     }

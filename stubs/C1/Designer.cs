@@ -166,6 +166,8 @@ namespace C1.Win.C1ReportDesigner
 
         public event CreateFieldEventHandler CreateField;
         public event EventHandler SelectionChanged;
+        /// <summary>The user changed the report on the surface: moved or resized fields, or edited a field's text in place.</summary>
+        public event EventHandler ValueChanged;
 
         [Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
         public C1.C1Report.C1Report Report
@@ -457,6 +459,7 @@ namespace C1.Win.C1ReportDesigner
                 OnCreateField(new CreateFieldEventArgs(_dragSection, twips, r, CreateFieldInfo));
             }
             else if (d != Drag.None) Invalidate();
+            if ((d == Drag.Move || d == Drag.Resize) && _start.Any(kv => kv.Key.Bounds != kv.Value)) ValueChanged?.Invoke(this, EventArgs.Empty);
         }
 
         protected override void OnMouseDoubleClick(MouseEventArgs e)
@@ -489,6 +492,7 @@ namespace C1.Win.C1ReportDesigner
                 UndoStack.SaveState();
                 _editField.Text = ed.Text;
                 OnSelectionChanged();
+                ValueChanged?.Invoke(this, EventArgs.Empty);
             }
             Controls.Remove(ed);
             ed.Dispose();
