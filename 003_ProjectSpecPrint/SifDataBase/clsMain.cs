@@ -386,7 +386,8 @@ namespace SifDataBase
 
         private static double? Round(double? value)
         {
-            return value.HasValue ? Math.Round(value.Value, 2, MidpointRounding.AwayFromZero) : (double?)null;
+            // in decimal, so a half cent (264.775, held in a double as 264.77499…) rounds away from zero
+            return value.HasValue ? (double)Math.Round((decimal)value.Value, 2, MidpointRounding.AwayFromZero) : (double?)null;
         }
 
         private static double? Percent(double? part, double? whole)

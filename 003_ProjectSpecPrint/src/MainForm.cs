@@ -169,7 +169,7 @@ namespace ProjectSpecPrint
             // stop the program from running by closing all open forms
             for (int i = Application.OpenForms.Count - 1; i >= 0; i--)
             {
-                Application.OpenForms[i].Close();
+                Application.OpenForms[i].BeginInvoke(new MethodInvoker(Application.OpenForms[i].Close));
             }
             return;
         }
@@ -278,7 +278,7 @@ namespace ProjectSpecPrint
                 {
                     DoPreview();
                     DoPreviewPrint();
-                    Close();
+                    BeginInvoke(new MethodInvoker(Close));
                 }
             }
             else
@@ -895,6 +895,8 @@ namespace ProjectSpecPrint
             _preview.Document = null;
             if (_designer.Report != null)
                 RenderPreview();
+            // the ribbon and caption for the rendered pages
+            UpdateUI();
         }
         ShowStatus();
         Update();

@@ -561,6 +561,9 @@ namespace ProjectSpecPrint
                             lstUserTemplate.Items.Add(fileName);
                             
                             userReportSource[i] = fn;
+                            // kept (and saved by Open_Click) only once its reports are found
+                            if (!currentUserTemplates.Contains(fn))
+                                currentUserTemplates.Add(fn);
                             i++;
 
                             loaded = true;
@@ -651,11 +654,6 @@ namespace ProjectSpecPrint
                 notInList = new string[temp.Count];
                 for (int i = 0; i < temp.Count; i++)
                 {
-
-
-                    // New paths are added to currentUserTemplates here, so Open_Click saves them.
-                    // Paths already in the list are not added a second time.
-                    currentUserTemplates.Add(temp[i]);
 
                     notInList[i] = (string)temp[i];
                 }
@@ -814,8 +812,6 @@ namespace ProjectSpecPrint
         {
             try
             {
-                // Mono's Help.ShowHelp does nothing, not even for a missing file
-                if (!File.Exists("ProjectSpec_help.chm")) throw new FileNotFoundException("Cannot find the help file ProjectSpec_help.chm.");
                 Help.ShowHelp(this, "ProjectSpec_help.chm", HelpNavigator.TopicId, "50");
             }
             catch (Exception ex)

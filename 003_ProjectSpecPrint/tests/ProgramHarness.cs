@@ -42,11 +42,11 @@ namespace ProjectSpecPrint.Tests
         }
 
         /// <summary>PSwin4.ini naming the example SIF, the template folder and the function.</summary>
-        protected static void WriteIni(string templates, string function)
+        protected static void WriteIni(string templates, string function, string sif = "Example.sif")
         {
             Directory.CreateDirectory(Path.GetDirectoryName(IniPath));
             File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
-                Path.Combine(Dir, "Example.sif"), templates, function));
+                Path.Combine(Dir, sif), templates, function));
         }
     }
 

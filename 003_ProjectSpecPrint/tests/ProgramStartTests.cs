@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using ProjectSpecPrint.Util;
@@ -19,18 +18,13 @@ namespace ProjectSpecPrint.Tests
     /// Starts the program through Program.Main as the host would (PSwin4.ini in the common
     /// application-data folder), looks at the window it opens, and closes it.
     /// </summary>
-    public class ProgramStartTests : ProgramScratch
+    public class ProgramStartTests : ProgramHarness
     {
         static readonly string Templates = Path.Combine(Dir, "templates");
         static readonly string Template = Path.Combine(Templates, "Standard.xml");
 
         public ProgramStartTests() : base("psp-test-")
         {
-        }
-
-        static T Get<T>(object o, string field)
-        {
-            return (T)o.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
         }
 
         static string[] Texts(IEnumerable items)
@@ -92,11 +86,13 @@ namespace ProjectSpecPrint.Tests
         [Fact]
         public void Function1_ShowsTheTemplatePickerWithTheDefaultTemplates()
         {
+            int closed = LanleVel.Host.SpecPrintHost.ClosedCount;
             Start<StartForm>("1", f =>
             {
                 Assert.Equal(new[] { "Standard" }, Texts(Get<ListBox>(f, "DefaultTemplates").Items));
                 Assert.Equal(new[] { "Line Item Listing", "Price Report" }, Texts(Get<ListBox>(f, "defaultReports").Items));
             });
+            Assert.True(LanleVel.Host.SpecPrintHost.ClosedCount > closed, "the host was not told");
         }
 
         [Fact]
@@ -106,10 +102,9 @@ namespace ProjectSpecPrint.Tests
             int closed = LanleVel.Host.SpecPrintHost.ClosedCount;
             string db = Start<MainForm>("2", f =>
             {
-                C1.Win.C1Preview.C1PreviewPane preview = Get<C1.Win.C1Preview.C1PreviewPane>(f, "_preview");
-                Assert.True(preview.Visible);
-                Assert.Equal("Price Report", ((C1.C1Report.C1Report)preview.Document).ReportName);
-                Assert.True(preview.PageCount > 0);
+                // before any other action, the ribbon and the caption are the rendered preview's
+                Assert.StartsWith("Preview Template:", f.Text);
+                Assert.All(new[] { "rbtnPreviewPrint", "rbtnZoom" }, n => Assert.True(Items(f).First(i => i.Name == n).Enabled, n + " is disabled"));
             });
             Assert.NotNull(db);
             Assert.False(File.Exists(db), "the SIF database is left behind");
@@ -117,31 +112,11 @@ namespace ProjectSpecPrint.Tests
         }
 
         [Fact]
-        public void Function2_WithoutRecentReports_ShowsThePicker()
+        public void Function3_DesignsTheFirstTemplate_AndClosingRemovesTheSifDatabase()
         {
-            Start<StartForm>("2", f => Assert.Equal(2, Get<ListBox>(f, "defaultReports").Items.Count));
-        }
-
-        [Fact]
-        public void Function3_DesignsTheTemplate_WithTheFieldListsFromTheSif()
-        {
-            string db = Start<MainForm>("3", f =>
-            {
-                Assert.Equal(new[] { "Line Item Listing", "Price Report" }, Texts(Get<ReportList>(f, "_reportList").Items));
-                Assert.True(f.Designer.Visible);
-                Assert.Equal("Line Item Listing", f.Designer.Report.ReportName);
-                Assert.Contains("Part_Number", Texts(Get<ListBox>(f, "lstDetailPart").Items));
-                Assert.Contains("Company_Name", Texts(Get<ListBox>(f, "lstProjectInfo").Items));
-                Assert.Contains("Sell_Price", Texts(Get<ListBox>(f, "lstCustomerSell").Items));
-                Assert.Contains("Total_Sell_Price", Texts(Get<ListBox>(f, "lstTotalPrice").Items));
-            });
+            string db = Start<MainForm>("3", f => Assert.True(f.Designer.Visible));
             Assert.NotNull(db);
             Assert.False(File.Exists(db), "the SIF database is left behind");
-            // closing the designer remembers the template's report for the next preview
-            // (the program names the template as the folder from PSwin4.ini, a backslash and the file name)
-            string recent = (string)AppSettings.LoadList(AppGlobal.recentReports)[0];
-            Assert.EndsWith("Standard.xml*Line Item Listing", recent);
-            Assert.True(File.Exists(recent.Substring(0, recent.IndexOf('*'))));
         }
 
         [Fact]

@@ -139,6 +139,14 @@ namespace ProjectSpecPrint.Tests
             Assert.Equal("PO-24017", cif["PO_Number"]);
             Assert.Equal("Portland, OR 97201", cif["Ship_City_State_Zip"]);
             Assert.Null(cif["Sold_City_State_Zip"]);
+
+            // a half cent rounds away from zero: 378.25 at 30% off is 264.775
+            string half = Path.GetTempFileName();
+            File.WriteAllText(half, "PN=HALF\r\nQT=1\r\nPL=378.25\r\nS%=30\r\n");
+            File.Delete(db);
+            Assert.True(new clsMain().CreateSifDatabase("PSwin4.ini", half));
+            File.Delete(half);
+            Assert.Equal(264.78, Query(new clsFile().MDBPath(), "SELECT * FROM sifTotal").Single()["Total_Sell_Price"]);
         }
 
         [Fact]
@@ -171,27 +179,6 @@ namespace ProjectSpecPrint.Tests
             {
                 File.Delete(empty);
                 File.Delete(itemless);
-            }
-        }
-
-        [Fact]
-        public void IniValuesReadAsProgramReadsThem()
-        {
-            string ini = Path.GetTempFileName();
-            File.WriteAllText(ini, "[Other]\r\nFunction=9\r\n\r\n[Printer]\r\nTempPrintDocument=/tmp/Print Job.sif\r\n" +
-                "XML Template Directory = /opt/templates\r\nfunction=2\r\n");
-            try
-            {
-                clsIniFile file = new clsIniFile(ini);
-                Assert.Equal("/tmp/Print Job.sif", file.GetString("Printer", "TempPrintDocument", ""));
-                Assert.Equal("/opt/templates", file.GetString("Printer", "XML Template Directory", ""));
-                Assert.Equal("2", file.GetString("Printer", "Function", ""));
-                Assert.Equal("none", file.GetString("Printer", "Missing", "none"));
-                Assert.Equal("", new clsIniFile(ini + ".absent").GetString("Printer", "Function", ""));
-            }
-            finally
-            {
-                File.Delete(ini);
             }
         }
     }

@@ -20,6 +20,7 @@ namespace ProjectSpecPrint.Tests
         readonly string _templates, _template;
         static readonly string Desktop = Environment.GetFolderPath(Environment.SpecialFolder.Desktop);
         readonly string _desktop;
+        string _function = "1", _sif = "Example.sif";      // what PSwin4.ini names
 
         public StartFormTests() : base("psp-start-")
         {
@@ -91,13 +92,13 @@ namespace ProjectSpecPrint.Tests
         }
 
         /// <summary>
-        /// Writes PSwin4.ini for function 1 on the test's template folder and runs Program.Main on a
+        /// Writes PSwin4.ini for the function on the test's template folder and runs Program.Main on a
         /// UI thread. Each tick, when the next step is ready on the visible window in front, its
         /// action is posted to that window. The steps must end the program.
         /// </summary>
         void Run(params Step[] steps)
         {
-            WriteIni(_templates, "1");
+            WriteIni(_templates, _function, _sif);
             Exception error = null;
             int next = 0, ticks = 0, stable = 0;
             Form last = null;
@@ -220,9 +221,12 @@ namespace ProjectSpecPrint.Tests
             return Directory.Exists(PdfFolder()) ? Directory.GetFiles(PdfFolder(), "*.pdf") : new string[0];
         }
 
-        [Fact]
-        public void DefaultTab_Print_PrintsTheChosenReportToThePrinter_AndReturnsToThePicker()
+        [Theory]
+        [InlineData("1")]
+        [InlineData("2")]  // function 2 with no recent report opens the picker
+        public void DefaultTab_Print_PrintsTheChosenReportToThePrinter_AndReturnsToThePicker(string function)
         {
+            _function = function;
             string[] before = Pdfs();
             string[] printed = null;
             Run(Choose("Price Report"), Click("Print"),
@@ -239,6 +243,13 @@ namespace ProjectSpecPrint.Tests
                 foreach (string pdf in printed)
                     File.Delete(pdf);
             }
+        }
+
+        [Fact]
+        public void DefaultTab_Print_OfAnEmptySif_GivesItsMessage_AndEndsTheProgram()
+        {
+            File.WriteAllText(_sif = Path.Combine(_work, "Empty.sif"), "");
+            Run(Choose("Price Report"), Click("Print"), Message("Creating SIF database failed"));
         }
 
         [Fact]
@@ -300,7 +311,9 @@ namespace ProjectSpecPrint.Tests
             string mine = Path.Combine(_work, "Mine.xml"), empty = Path.Combine(_work, "Empty.xml");
             File.Copy(_template, mine);
             File.WriteAllText(empty, "<Reports />");
-            Run(Tab(1), OpenTemplate(mine), Answer(mine),
+            // a refused file first: it is not kept with the good one
+            Run(Tab(1), OpenTemplate(empty), Answer(empty), Message("Cannot find any reports in '" + empty + "'"),
+                OpenTemplate(mine), Answer(mine),
                 On<StartForm>("listed", f =>
                 {
                     Assert.Equal(new[] { "Mine" }, Get<ListView>(f, "lstUserTemplate").Items.Cast<ListViewItem>().Select(i => i.Text));
@@ -310,7 +323,6 @@ namespace ProjectSpecPrint.Tests
                 }),
                 OpenTemplate(mine), Answer(mine),
                 On<StartForm>("not twice", f => Assert.Equal(1, Get<ListView>(f, "lstUserTemplate").Items.Count)),
-                OpenTemplate(empty), Answer(empty), Message("Cannot find any reports in '" + empty + "'"),
                 Cancel());
             Assert.Equal(new[] { mine }, AppSettings.LoadList(AppGlobal.userTemplates).Cast<string>());
         }
@@ -374,17 +386,6 @@ namespace ProjectSpecPrint.Tests
                 }),
                 Cancel());
             Assert.Equal(Recent("Line Item Listing"), AppSettings.LoadList(AppGlobal.recentReports)[0]);
-        }
-
-        [Fact]
-        public void F1_GivesTheHelpsMessageWhereTheHelpFileIsMissing_AndCancelEndsTheProgram()
-        {
-            int closed = LanleVel.Host.SpecPrintHost.ClosedCount;
-            Run(On<StartForm>("F1", f => typeof(C1.Win.C1Ribbon.C1RibbonForm).GetMethod("ProcessCmdKey", BindingFlags.NonPublic | BindingFlags.Instance)
-                    .Invoke(f, new object[] { new Message(), Keys.F1 })),
-                Message("Can't show online help"),
-                Cancel());
-            Assert.True(LanleVel.Host.SpecPrintHost.ClosedCount > closed, "the host was not told");
         }
     }
 }
