@@ -269,6 +269,92 @@ namespace ProjectSpecPrint.Tests
     
 
         [Fact]
+        public void Preview_EvaluatesTheExpressions_RunsTheScripts_AndDrawsSubreports()
+        {
+            string png = Path.Combine(_work, "desk.png"), sif = Path.Combine(Dir, "Example.sif"), example = File.ReadAllText(sif);
+            using (Bitmap b = new Bitmap(8, 8))
+            {
+                using (Graphics g = Graphics.FromImage(b))
+                    g.Clear(Color.Lime);
+                b.Save(png);
+            }
+            // the desk has a picture (a SIF line ImageFile=<path>), the other items none
+            File.WriteAllText(sif, example.Replace("QT=2", "QT=2\r\nImageFile=" + png));
+            try
+            {
+                Run(f =>
+                {
+                    Click(f, "rbtnNewReport");
+                    Click(f, "rbtnItemNumber");
+                    Drag(f, SectionTypeEnum.Detail, 2);
+                    Click(f, "rbtnRecordPerPage");
+                    Drag(f, SectionTypeEnum.Detail, 480);
+                    AnswerExpression("[Item] & \"/\" & RecordPerPage1.Value & \". \" & Part_Number & \": \" & Quantity * List_Price");
+                    Click(f, "rbtnFieldCalculated");
+                    Drag(f, SectionTypeEnum.Detail, 100, 300);
+                    Click(f, "rbtnFieldBoundPicture/Pictures");
+                    Drag(f, SectionTypeEnum.Detail, 420, 40, 40);
+                    Click(f, "rbtnFieldPageBreak");
+                    Drag(f, SectionTypeEnum.Detail, 540);
+                    Click(f, "rbtnFieldCommonCalculated/" + CommonFields.PageNofM);
+                    Drag(f, SectionTypeEnum.PageFooter, 2, 150);
+                    Click(f, "rbtnFieldCommonCalculated/" + CommonFields.Date);
+                    Drag(f, SectionTypeEnum.PageFooter, 200, 250);
+                    Click(f, "rbtnFieldSubReport/Price Report");
+                    Drag(f, SectionTypeEnum.Header, 2, 600);
+                    Click(f, "rbtnPreview");
+
+                    C1.Win.C1Preview.C1PreviewPane preview = Get<C1.Win.C1Preview.C1PreviewPane>(f, "_preview");
+                    C1Report doc = (C1Report)preview.Document;
+                    Assert.Equal(3, preview.PageCount);
+                    // item number and record counter from the scripts, and the product of two columns, one item a page
+                    Assert.Equal(new[] { "0 1/1. DSK6030: 1700", "1 2/2. CHR200: 1680", "2 3/3. FIL3D: 610" }, preview.FindText(": ").Select(h => h.Key + " " + h.Value));
+                    Assert.Equal(new[] { 0, 1, 2 }, new[] { 1, 2, 3 }.Select(n => preview.FindText("Page " + n + " of 3").Single().Key));
+                    Assert.Equal(3, preview.FindText(DateTime.Today.ToString("MMMM d, yyyy", System.Globalization.CultureInfo.InvariantCulture)).Count);
+                    // the bound picture only where the item has one
+                    Func<int, bool> lime = p =>
+                    {
+                        Bitmap page = (Bitmap)doc.PageImages[p];
+                        for (int x = 0; x < page.Width; x += 3)
+                            for (int y = 0; y < page.Height; y += 3)
+                                if (page.GetPixel(x, y).ToArgb() == Color.Lime.ToArgb())
+                                    return true;
+                        return false;
+                    };
+                    Assert.True(lime(0));
+                    Assert.False(lime(1));
+                    // the subreport: its own title and records on the first page
+                    Assert.Contains(preview.FindText("Price Report"), h => h.Key == 0);
+                    Assert.Contains(preview.FindText("FIL3D"), h => h.Key == 0 && h.Value == "FIL3D");
+                });
+            }
+            finally
+            {
+                File.WriteAllText(sif, example);
+            }
+        }
+
+        [Fact]
+        public void Save_WithEmbedImages_WritesAPictureFileIntoTheTemplate_AndOpenReadsItBack()
+        {
+            string png = Path.Combine(_work, "logo.png"), template = Path.Combine(_work, "Standard.xml");
+            using (Bitmap b = new Bitmap(8, 8))
+                b.Save(png);
+            Run("3", f =>
+            {
+                Assert.True(f._embedImages);
+                AnswerFile(png);
+                Click(f, "rbtnFieldUnboundPicture");
+                string name = Drag(f, SectionTypeEnum.Header, 400).Name;
+                Click(f, "rbtnSave");
+                File.Delete(png);
+                AnswerFile(template);
+                Click(f, "rbtnOpen");
+                Assert.IsAssignableFrom<Image>(f.Designer.Report.Fields[name].Picture);
+            });
+        }
+
+        [Fact]
         public void Selection_ShowsInThePropertyGrid_ThroughTheWrappers_OrRaw_AndEditsThereChangeTheReport()
         {
             Run(f =>

@@ -348,6 +348,12 @@ namespace ProjectSpecPrint.Tests
             Assert.True(File.Exists(Path.Combine(_work, "PagedHTML_2.htm")));
             Assert.Equal(pages, PdfPages(Path.Combine(_work, "PDF.pdf")));
             Assert.Equal("II*", File.ReadAllText(Path.Combine(_work, "TIFF.tif")).Substring(0, 3));
+            // text keeps its point size at 150 dpi: the 16-pt title's letters stand some 30 px tall
+            using (System.Drawing.Bitmap tif = new System.Drawing.Bitmap(Path.Combine(_work, "TIFF.tif")))
+            {
+                int[] ink = Enumerable.Range(70, 50).Where(y => Enumerable.Range(0, 600).Any(x => tif.GetPixel(x, y).GetBrightness() < 0.5f)).ToArray();
+                Assert.InRange(ink.Last() - ink.First() + 1, 27, 35);
+            }
             Assert.Contains("DSK6030", File.ReadAllText(Path.Combine(_work, "DrillDown.htm")));
             Assert.Contains("DSK6030", File.ReadAllText(Path.Combine(_work, "Unsaved.htm")));
         }

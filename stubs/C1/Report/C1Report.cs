@@ -1,7 +1,7 @@
 // Stands in for the C1 controls (C1.C1Report.C1Report). Report definitions are kept in the stand-in's own plain
 // XML: a <Reports> document holds <Report Name="..."> elements, each with <ReportInfo/>, <Font/>, <Layout/>,
 // <DataSource/>, <Sections><Section/>...</Sections> and <Fields><Field/>...</Fields>; every simple property is an
-// attribute. Scripts (OnOpen, OnFormat, OnPrint) are kept and saved but not run.
+// attribute. Scripts (OnOpen, OnFormat, OnPrint) are kept and saved, and run when the report renders.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -80,7 +80,7 @@ namespace C1.C1Report
             {
                 var sb = new StringBuilder();
                 using (var w = XmlWriter.Create(sb, new XmlWriterSettings { OmitXmlDeclaration = true, Indent = true }))
-                    Save(w, true, false);
+                    Save(w, false, false);
                 return sb.ToString();
             }
             set
@@ -138,13 +138,13 @@ namespace C1.C1Report
         }
 
         /// <summary>Writes this report as one &lt;Report&gt; element. Images are always embedded (as PNG);
-        /// picture file paths stay paths.</summary>
+        /// picture file paths too with embedImages, else they stay paths.</summary>
         public void Save(XmlWriter w, bool embedImages, bool unused)
         {
-            Write(w, new HashSet<C1Report>());
+            Write(w, new HashSet<C1Report>(), embedImages);
         }
 
-        void Write(XmlWriter w, HashSet<C1Report> seen)
+        void Write(XmlWriter w, HashSet<C1Report> seen, bool embed)
         {
             seen.Add(this);
             w.WriteStartElement("Report");
@@ -155,21 +155,22 @@ namespace C1.C1Report
             Attr(w, "MaxPages", MaxPages);
             WriteObject(w, "ReportInfo", ReportInfo, null);
             WriteObject(w, "Font", Font, null);
-            WriteObject(w, "Layout", Layout, null);
+            WriteObject(w, "Layout", Layout, null, embed);
             WriteObject(w, "DataSource", DataSource, null);
             w.WriteStartElement("Sections");
             foreach (Section s in Sections) WriteObject(w, "Section", s, null);
             w.WriteEndElement();
             w.WriteStartElement("Fields");
-            foreach (Field f in _fields) WriteObject(w, "Field", f, seen);
+            foreach (Field f in _fields) WriteObject(w, "Field", f, seen, embed);
             w.WriteEndElement();
             w.WriteEndElement();
         }
 
         static readonly HashSet<string> s_skip = new HashSet<string> { "Bounds", "ParentReport", "Fields", "Recordset" };
 
-        static void WriteObject(XmlWriter w, string element, object o, HashSet<C1Report> seen)
+        static void WriteObject(XmlWriter w, string element, object o, HashSet<C1Report> seen, bool embed = false)
         {
+            Func<PropertyInfo, object, Image> image = (p, v) => v as Image ?? (embed && p.Name == "Picture" ? FieldPainter.GetImage(v) : null);
             w.WriteStartElement(element);
             if (o is Field && o.GetType() != typeof(Field)) Attr(w, "FieldType", o.GetType().FullName + ", " + o.GetType().Assembly.GetName().Name);
             foreach (PropertyInfo p in o.GetType().GetProperties())
@@ -178,14 +179,14 @@ namespace C1.C1Report
                 if (!p.CanWrite && p.Name != "Type") continue;
                 object v = p.GetValue(o, null);
                 if (v == null || v is FontHolder || v is C1Report) continue;
-                if (v is Image || (p.Name == "Tag" && !(v is string))) continue;
+                if (image(p, v) != null || (p.Name == "Tag" && !(v is string))) continue;
                 Attr(w, p.Name, v);
             }
             foreach (PropertyInfo p in o.GetType().GetProperties())
             {
                 object v = p.CanRead && p.GetIndexParameters().Length == 0 && !s_skip.Contains(p.Name) ? p.GetValue(o, null) : null;
                 if (v is FontHolder) WriteObject(w, "Font", v, null);
-                else if (v is Image img)
+                else if (image(p, v) is Image img)
                 {
                     w.WriteStartElement(p.Name);
                     using (var ms = new MemoryStream()) using (var bmp = new Bitmap(img)) { bmp.Save(ms, ImageFormat.Png); w.WriteString(Convert.ToBase64String(ms.ToArray())); }
@@ -194,7 +195,7 @@ namespace C1.C1Report
                 else if (v is C1Report sub && seen != null && !seen.Contains(sub))
                 {
                     w.WriteStartElement(p.Name);
-                    sub.Write(w, seen);
+                    sub.Write(w, seen, embed);
                     w.WriteEndElement();
                 }
             }

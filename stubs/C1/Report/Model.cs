@@ -22,12 +22,12 @@ namespace C1.C1Report
         public FontHolder Clone() { return (FontHolder)MemberwiseClone(); }
 
         /// <summary>Makes a GDI+ font (the caller disposes it); a missing family falls back to the default one.</summary>
-        public Font CreateFont(float scale = 1)
+        public Font CreateFont(float scale = 1, GraphicsUnit unit = GraphicsUnit.Point)
         {
             FontStyle st = (Bold ? FontStyle.Bold : 0) | (Italic ? FontStyle.Italic : 0) | (Underline ? FontStyle.Underline : 0);
             float size = Math.Max(1f, Size * scale);
-            try { return new Font(Name ?? "Arial", size, st, GraphicsUnit.Point); }
-            catch { return new Font(FontFamily.GenericSansSerif, size, st, GraphicsUnit.Point); }
+            try { return new Font(Name ?? "Arial", size, st, unit); }
+            catch { return new Font(FontFamily.GenericSansSerif, size, st, unit); }
         }
 
         public override string ToString() { return string.Format("{0}, {1}pt", Name, Size); }

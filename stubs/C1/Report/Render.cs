@@ -1,7 +1,8 @@
 // Stands in for the C1 controls (C1.C1Report rendering): lays a report out on pages from its data and draws them.
 // Header once, PageHeader/PageFooter on every page, Detail once per record (in columns), Footer at the end.
-// A calculated field shows the value of the column its text names, Sum(column) the sum over the records,
-// Page/Pages the page numbers, other text as it is.
+// A calculated field shows the value of its expression (Script.cs); the report's scripts run as it is laid out:
+// OnOpen first, a section's OnFormat before it is laid out and OnPrint as it goes on the page. A subreport field
+// shows its report, laid out inside the field over its own records.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -15,10 +16,11 @@ using System.Windows.Forms;
 
 namespace C1.C1Report
 {
-    /// <summary>One drawn thing on a rendered page; R is in twips from the page's top left corner.</summary>
+    /// <summary>One drawn thing on a rendered page; R (and Clip, where it is drawn only inside a subreport's box) is
+    /// in twips from the page's top left corner.</summary>
     internal class PageItem
     {
-        public Field F; public RectangleF R; public string Text; public Color Back;
+        public Field F; public RectangleF R, Clip; public string Text; public Color Back;
     }
 
     /// <summary>The rendered pages as images (96 dpi), drawn when asked for.</summary>
@@ -60,6 +62,22 @@ namespace C1.C1Report
             finally { IsBusy = false; }
         }
 
+        /// <summary>Lays the report out as a subreport of that width over its own records: the items, from the
+        /// box's top left, and their height.</summary>
+        internal List<PageItem> RenderBox(float width, out float height)
+        {
+            height = 0;
+            if (IsBusy) return new List<PageItem>();  // a report inside itself
+            IsBusy = true;
+            try
+            {
+                _pages.Clear();
+                height = new Renderer(this, DataSource.GetData(false) ?? new DataTable(), width).Run();
+                return _pages[0];
+            }
+            finally { IsBusy = false; }
+        }
+
         internal Bitmap GetPageImage(int index, float dpi)
         {
             SizeF ps = PageSizeTwips;
@@ -86,7 +104,13 @@ namespace C1.C1Report
                     (float)Layout.Width * scale, (ps.Height - (float)(Layout.MarginTop + Layout.MarginBottom)) * scale);
                 FieldPainter.DrawImage(g, bg, area, Layout.PictureAlign, Layout.PictureScale, scale);
             }
-            foreach (PageItem it in _pages[index]) FieldPainter.Draw(g, it, scale, origin);
+            foreach (PageItem it in _pages[index])
+            {
+                GraphicsState st = g.Save();
+                if (!it.Clip.IsEmpty) g.IntersectClip(new RectangleF(origin.X + it.Clip.X * scale, origin.Y + it.Clip.Y * scale, it.Clip.Width * scale, it.Clip.Height * scale));
+                FieldPainter.Draw(g, it, scale, origin);
+                g.Restore(st);
+            }
         }
 
         /// <summary>The page's texts as lines, roughly where they stand (one character per 1/12 inch).</summary>
@@ -115,7 +139,7 @@ namespace C1.C1Report
 
         internal IEnumerable<PageItem> PageItems(int index) { return _pages[index]; }
 
-        class Renderer
+        partial class Renderer
         {
             readonly C1Report _r;
             readonly DataTable _data;
@@ -123,7 +147,8 @@ namespace C1.C1Report
             float _y, _left, _top, _bottom, _width, _detailTop;
             readonly Section _ph, _pf;
 
-            public Renderer(C1Report r, DataTable data)
+            /// <summary>With a width, lays the report out as a subreport: one page of that width, no page header or footer.</summary>
+            public Renderer(C1Report r, DataTable data, float width = 0)
             {
                 _r = r; _data = data;
                 SizeF ps = r.PageSizeTwips;
@@ -131,6 +156,8 @@ namespace C1.C1Report
                 _bottom = ps.Height - (float)r.Layout.MarginBottom; _width = (float)r.Layout.Width;
                 if (_bottom - _top < 720) _bottom = _top + 720;
                 _ph = r.Sections.PageHeader; _pf = r.Sections.PageFooter;
+                _fields = r._fields.ConvertAll(f => (Field)f.Clone());
+                if (width > 0) { _left = _top = 0; _width = width; _bottom = float.MaxValue; _ph = _pf = new Section(r, SectionTypeEnum.PageFooter); }
             }
 
             float FooterSpace { get { return _pf.Visible ? (float)_pf.Height : 0; } }
@@ -165,9 +192,11 @@ namespace C1.C1Report
                 return false;
             }
 
-            public void Run()
+            /// <summary>Lays the report out; returns where the last page's content ends.</summary>
+            public float Run()
             {
                 Section det = _r.Sections.Detail, ftr = _r.Sections.Footer;
+                Exec(_r.OnOpen, Row(0));
                 NewPage();
                 int cols = Math.Max(1, _r.Layout.Columns), col = 0, onPage = 0;
                 float colW = _width / cols, rowH = 0;
@@ -218,6 +247,7 @@ namespace C1.C1Report
                     foreach (PageItem it in _r._pages[p])
                         if (it.Text != null && it.Text.IndexOf('\u0001') >= 0)
                             it.Text = it.Text.Replace(PageToken, (p + 1).ToString()).Replace(PagesToken, n.ToString());
+                return _y;
             }
 
             float Measure(Section s, DataRow row, float width) { return Layout(s, 0, 0, width, row, null); }
@@ -226,15 +256,24 @@ namespace C1.C1Report
             /// <summary>Lays out a section at (x, y); returns its height after growing fields.</summary>
             float Layout(Section s, float x, float y, float width, DataRow row, List<PageItem> page)
             {
-                var fields = new List<Field>();
-                foreach (Field f in s.Fields) if (f.Visible) fields.Add(f);
+                var key = Tuple.Create(s, row);
+                if (page != null && key.Equals(_formatted)) _formatted = null;  // measured just before: OnFormat has run
+                else { Exec(s.OnFormat, row); if (page == null) _formatted = key; }
+                if (page != null) Exec(s.OnPrint, row);
+                var fields = _fields.FindAll(f => f.Section == s.Type && f.Visible);
                 var texts = new Dictionary<Field, string>();
                 var grow = new Dictionary<Field, float>();
+                var subs = new Dictionary<Field, List<PageItem>>();
                 foreach (Field f in fields)
                 {
-                    string t = Evaluate(f, row);
+                    string t = f.Subreport != null ? "" : Evaluate(f, row);
                     texts[f] = t;
-                    if (f.CanGrow && !string.IsNullOrEmpty(t) && f.CheckBox == CheckBoxEnum.None)
+                    if (f.Subreport != null)
+                    {
+                        subs[f] = f.Subreport.RenderBox((float)f.Width, out float need);
+                        if (f.CanGrow && need > f.Height) grow[f] = need - (float)f.Height;
+                    }
+                    else if (f.CanGrow && !string.IsNullOrEmpty(t) && f.CheckBox == CheckBoxEnum.None)
                     {
                         float need = FieldPainter.MeasureTextHeight(f, t);
                         if (need > f.Height) grow[f] = need - (float)f.Height;
@@ -256,7 +295,18 @@ namespace C1.C1Report
                 {
                     if (s.BackColor.A > 0 && s.BackColor.ToArgb() != Color.White.ToArgb())
                         page.Add(new PageItem { R = new RectangleF(x, y, width, height), Back = s.BackColor });
-                    foreach (Field f in fields) page.Add(new PageItem { F = f, R = rects[f], Text = texts[f] });
+                    foreach (Field f in fields)
+                    {
+                        page.Add(new PageItem { F = (Field)f.Clone(), R = rects[f], Text = texts[f] });
+                        RectangleF box = rects[f];
+                        if (subs.TryGetValue(f, out List<PageItem> items))
+                            foreach (PageItem it in items.FindAll(i => i.R.Top < box.Height && i.R.Left < box.Width))
+                            {
+                                it.R.Offset(box.Location);
+                                it.Clip = box;
+                                page.Add(it);
+                            }
+                    }
                 }
                 return height;
             }
@@ -266,22 +316,8 @@ namespace C1.C1Report
                 string text = f.Text ?? "";
                 if (f.RTF) text = FieldPainter.StripRtf(text);
                 if (!f.Calculated) return text;
-                string expr = text.Trim();
-                object v = text;
-                Match m = Regex.Match(expr, @"^Sum\s*\(\s*(.+?)\s*\)$", RegexOptions.IgnoreCase);
-                string col;
-                if (m.Success && (col = Column(m.Groups[1].Value)) != null)
-                {
-                    decimal sum = 0;
-                    foreach (DataRow r in _data.Rows)
-                        if (decimal.TryParse(Convert.ToString(r[col], CultureInfo.InvariantCulture), NumberStyles.Any, CultureInfo.InvariantCulture, out decimal d)) sum += d;
-                    v = sum;
-                }
-                else if ((col = Column(expr)) != null) v = row == null ? null : row[col];
-                else if (expr.Equals("Page", StringComparison.OrdinalIgnoreCase) || expr.Equals("[Page]", StringComparison.OrdinalIgnoreCase)) return PageToken;
-                else if (expr.Equals("Pages", StringComparison.OrdinalIgnoreCase) || expr.Equals("[Pages]", StringComparison.OrdinalIgnoreCase)) return PagesToken;
-                else if (expr.Length > 1 && expr[0] == '"' && expr[expr.Length - 1] == '"') v = expr.Substring(1, expr.Length - 2);
-                return FormatValue(v, f.Format);
+                try { return FormatValue(Compile(text.Trim())(row), f.Format); }
+                catch (Exception) { return text; }  // an expression it can't read shows as written
             }
 
             string Column(string name)
@@ -310,6 +346,7 @@ namespace C1.C1Report
                 case "long date": f = "D"; break;
                 case "short time": f = "t"; break;
                 case "long time": f = "T"; break;
+                case "general date": f = "G"; break;
             }
             if (v is string s)
             {
@@ -401,7 +438,7 @@ namespace C1.C1Report
             Image img = GetImage(f.Picture);
             if (img != null) DrawImage(g, img, r, f.PictureAlign, f.PictureScale, scale);
 
-            float fontScale = scale * 1440f / g.DpiY;
+            float fontScale = scale * 20;  // in pixels: libgdiplus draws point sizes at 96 dpi on any bitmap
             var inner = new RectangleF(r.X + (float)f.MarginLeft * scale, r.Y + (float)f.MarginTop * scale,
                 r.Width - (float)(f.MarginLeft + f.MarginRight) * scale, r.Height - (float)(f.MarginTop + f.MarginBottom) * scale);
             string text = it.Text ?? "";
@@ -417,16 +454,16 @@ namespace C1.C1Report
                         g.DrawLines(p, new[] { new PointF(box.X + sz * .2f, box.Y + sz * .5f), new PointF(box.X + sz * .42f, box.Y + sz * .75f), new PointF(box.X + sz * .8f, box.Y + sz * .25f) });
                 }
             }
-            else if (text.Length > 0 && f.Subreport == null && inner.Width > 0 && inner.Height > 0)
+            else if (text.Length > 0 && inner.Width > 0 && inner.Height > 0)
             {
                 bool numeric = decimal.TryParse(text, NumberStyles.Any, CultureInfo.CurrentCulture, out _);
                 Font font = null;
                 if (f.BarCode != BarCodeEnum.None)
                 {
                     text = "*" + text.ToUpperInvariant() + "*";
-                    try { font = new Font(FontFamily.GenericMonospace, Math.Max(1, f.Font.Size * fontScale), FontStyle.Bold); } catch { }
+                    try { font = new Font(FontFamily.GenericMonospace, Math.Max(1, f.Font.Size * fontScale), FontStyle.Bold, GraphicsUnit.Pixel); } catch { }
                 }
-                font = font ?? f.Font.CreateFont(fontScale);
+                font = font ?? f.Font.CreateFont(fontScale, GraphicsUnit.Pixel);
                 using (font)
                 using (var b = new SolidBrush(f.ForeColor))
                 using (StringFormat sf = Format(f.Align, f.WordWrap, numeric))
