@@ -3,26 +3,22 @@ namespace C1.C1Report
 {
     public enum FieldAlignEnum
     {
-        General, GeneralTop, GeneralMiddle, GeneralBottom,
+        General, GeneralTop,
         LeftTop, CenterTop, RightTop, JustTop,
         LeftMiddle, CenterMiddle, RightMiddle, JustMiddle,
         LeftBottom, CenterBottom, RightBottom, JustBottom
     }
     public enum CheckBoxEnum { None, CheckBox }
     public enum BarCodeEnum { None, Code39 }
-    public enum BorderStyleEnum { Transparent, Solid, Dash, Dot }
+    public enum BorderStyleEnum { Transparent, Solid }
     public enum LineSlantEnum { NoSlant, Slash, Backslash }
-    public enum ForcePageBreakEnum { None, After, BeforeAndAfter, jbForcePageBreakNone = None }
+    public enum ForcePageBreakEnum { None, After, jbForcePageBreakNone = None }
     public enum AnchorEnum { None }
     /// <summary>How a picture sits in its box; ScaleToFitMaintainAspect fits it keeping its aspect.</summary>
-    public enum PictureAlignEnum
-    {
-        LeftTop, CenterTop, RightTop, LeftMiddle, CenterMiddle, RightMiddle,
-        LeftBottom, CenterBottom, RightBottom, Stretch, ScaleToFitMaintainAspect
-    }
-    /// <summary>Clip: natural size; Stretch: fill the box; Scale: fit keeping the aspect; Min: fit only when larger.</summary>
-    public enum PictureScaleEnum { Clip, Stretch, Scale, Min }
-    public enum PictureShowEnum { jbCurrentPageOnly, jbFirstPageOnly }
+    public enum PictureAlignEnum { LeftTop, ScaleToFitMaintainAspect }
+    /// <summary>Clip: natural size; Scale: fit keeping the aspect; Min: fit only when larger.</summary>
+    public enum PictureScaleEnum { Clip, Scale, Min }
+    public enum PictureShowEnum { jbCurrentPageOnly }
     public enum TextDirectionEnum { Normal }
     public enum OrientationEnum { Default, Portrait, Landscape }
     public enum ColumnLayoutEnum { Down, Across }

@@ -156,14 +156,6 @@ namespace C1.C1Report
             return f;
         }
 
-        /// <summary>Copies every property of another field into this one.</summary>
-        public virtual void CopyFrom(Field f)
-        {
-            foreach (var p in typeof(Field).GetProperties())
-                if (p.CanWrite && p.GetSetMethod() != null && p.Name != "Bounds") p.SetValue(this, p.GetValue(f, null), null);
-            Font = f.Font == null ? new FontHolder() : f.Font.Clone();
-        }
-
         public override string ToString() { return Name; }
     }
 
@@ -204,7 +196,6 @@ namespace C1.C1Report
         }
 
         public bool Contains(string name) { return this[name] != null; }
-        public int IndexOf(Field field) { return Items.IndexOf(field); }
         public IEnumerator<Field> GetEnumerator() { return Items.GetEnumerator(); }
         IEnumerator IEnumerable.GetEnumerator() { return GetEnumerator(); }
     }
@@ -247,10 +238,7 @@ namespace C1.C1Report
             _items = new[] { SectionTypeEnum.Header, SectionTypeEnum.PageHeader, SectionTypeEnum.Detail, SectionTypeEnum.PageFooter, SectionTypeEnum.Footer }
                 .Select(t => new Section(report, t));
         }
-        public int Count { get { return _items.Length; } }
-        public Section this[int index] { get { return _items[index]; } }
         public Section this[SectionTypeEnum type] { get { return Array.Find(_items, s => s.Type == type); } }
-        public Section this[string name] { get { return Array.Find(_items, s => string.Equals(s.Name, name, StringComparison.OrdinalIgnoreCase)); } }
         public Section Detail { get { return this[SectionTypeEnum.Detail]; } }
         public Section Header { get { return this[SectionTypeEnum.Header]; } }
         public Section Footer { get { return this[SectionTypeEnum.Footer]; } }

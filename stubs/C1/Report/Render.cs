@@ -97,7 +97,7 @@ namespace C1.C1Report
             g.SmoothingMode = SmoothingMode.AntiAlias;
             g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias;
             Image bg = FieldPainter.GetImage(Layout.Picture);
-            if (bg != null && (index == 0 || Layout.PictureShow != PictureShowEnum.jbFirstPageOnly))
+            if (bg != null)
             {
                 SizeF ps = PageSizeTwips;
                 var area = new RectangleF(origin.X + (float)Layout.MarginLeft * scale, origin.Y + (float)Layout.MarginTop * scale,
@@ -186,9 +186,9 @@ namespace C1.C1Report
 
             bool BreaksAfter(Section s)
             {
-                if (s.ForcePageBreak == ForcePageBreakEnum.After || s.ForcePageBreak == ForcePageBreakEnum.BeforeAndAfter) return true;
+                if (s.ForcePageBreak == ForcePageBreakEnum.After) return true;
                 foreach (Field f in s.Fields)
-                    if (f.Visible && (f.ForcePageBreak == ForcePageBreakEnum.After || f.ForcePageBreak == ForcePageBreakEnum.BeforeAndAfter)) return true;
+                    if (f.Visible && f.ForcePageBreak == ForcePageBreakEnum.After) return true;
                 return false;
             }
 
@@ -478,8 +478,6 @@ namespace C1.C1Report
             if (f.BorderStyle != BorderStyleEnum.Transparent)
                 using (var p = new Pen(f.BorderColor, Math.Max(1f, (float)f.LineWidth * scale * 15f)))
                 {
-                    if (f.BorderStyle == BorderStyleEnum.Dash) p.DashStyle = DashStyle.Dash;
-                    if (f.BorderStyle == BorderStyleEnum.Dot) p.DashStyle = DashStyle.Dot;
                     if (f.LineSlant == LineSlantEnum.Slash) g.DrawLine(p, r.Left, r.Bottom, r.Right, r.Top);
                     else if (f.LineSlant == LineSlantEnum.Backslash) g.DrawLine(p, r.Left, r.Top, r.Right, r.Bottom);
                     else if (r.Height < 1 || r.Width < 1) g.DrawLine(p, r.Left, r.Top, r.Right, r.Bottom);
@@ -492,15 +490,14 @@ namespace C1.C1Report
             // natural size: the image's own resolution
             float w = img.Width * 1440f / Math.Max(1f, img.HorizontalResolution) * scale;
             float h = img.Height * 1440f / Math.Max(1f, img.VerticalResolution) * scale;
-            if (align == PictureAlignEnum.Stretch || scaleMode == PictureScaleEnum.Stretch) { w = r.Width; h = r.Height; }
-            else if (align == PictureAlignEnum.ScaleToFitMaintainAspect || scaleMode == PictureScaleEnum.Scale || (scaleMode == PictureScaleEnum.Min && (w > r.Width || h > r.Height)))
+            if (align == PictureAlignEnum.ScaleToFitMaintainAspect || scaleMode == PictureScaleEnum.Scale || (scaleMode == PictureScaleEnum.Min && (w > r.Width || h > r.Height)))
             {
                 float k = Math.Min(r.Width / Math.Max(1, w), r.Height / Math.Max(1, h));
                 w *= k; h *= k;
             }
-            string n = align.ToString();
-            float x = n.StartsWith("Center") || align == PictureAlignEnum.ScaleToFitMaintainAspect ? r.X + (r.Width - w) / 2 : n.StartsWith("Right") ? r.Right - w : r.X;
-            float y = n.EndsWith("Middle") || align == PictureAlignEnum.ScaleToFitMaintainAspect ? r.Y + (r.Height - h) / 2 : n.EndsWith("Bottom") ? r.Bottom - h : r.Y;
+            bool centre = align == PictureAlignEnum.ScaleToFitMaintainAspect;
+            float x = centre ? r.X + (r.Width - w) / 2 : r.X;
+            float y = centre ? r.Y + (r.Height - h) / 2 : r.Y;
             GraphicsState st = g.Save();
             g.IntersectClip(r);
             g.DrawImage(img, x, y, w, h);
