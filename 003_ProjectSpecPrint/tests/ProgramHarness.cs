@@ -49,6 +49,27 @@ namespace ProjectSpecPrint.Tests
             File.WriteAllText(IniPath, string.Format("[Printer]\r\nTempPrintDocument={0}\r\nXML Template Directory={1}\r\nFunction={2}\r\n",
                 Path.Combine(Dir, sif), templates, function));
         }
+
+        /// <summary>
+        /// Runs Program.Main on a UI thread with the timers that drive it (made and started on that
+        /// thread, disposed when Main returns); what Main throws goes to failed.
+        /// </summary>
+        protected static void RunMain(int seconds, Func<System.Windows.Forms.Timer[]> timers, Action<Exception> failed)
+        {
+            Thread ui = new Thread(() =>
+            {
+                System.Windows.Forms.Timer[] running = timers();
+                foreach (System.Windows.Forms.Timer t in running)
+                    t.Start();
+                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
+                catch (Exception ex) { failed(ex); }
+                foreach (System.Windows.Forms.Timer t in running)
+                    t.Dispose();
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.Start();
+            Assert.True(ui.Join(TimeSpan.FromSeconds(seconds)), "the program did not end");
+        }
     }
 
     /// <summary>
@@ -131,7 +152,7 @@ namespace ProjectSpecPrint.Tests
             WriteIni(_work, function);
             Exception error = null;
             bool ran = false;
-            Thread ui = new Thread(() =>
+            RunMain(100, () =>
             {
                 int ticks = 0, seen = 0;
                 HashSet<Form> answered = new HashSet<Form>();
@@ -179,16 +200,8 @@ namespace ProjectSpecPrint.Tests
                     if (!m.IsDisposed && m.Visible)
                         m.Close();
                 };
-                dialogs.Start();
-                start.Start();
-                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
-                catch (Exception ex) { error = error ?? ex; }
-                start.Dispose();
-                dialogs.Dispose();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.Start();
-            Assert.True(ui.Join(TimeSpan.FromSeconds(100)), "the program did not end");
+                return new[] { dialogs, start };
+            }, ex => error = error ?? ex);
             if (error != null)
                 throw new Exception("function " + function + " failed; dialogs: " + string.Join(" | ", _shown), error);
             Assert.True(ran, "the designer's window was not shown");

@@ -43,7 +43,7 @@ namespace ProjectSpecPrint.Tests
             Exception error = null;
             bool seen = false;
             string db = null;
-            Thread ui = new Thread(() =>
+            RunMain(120, () =>
             {
                 int ticks = 0;
                 System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 500 };
@@ -68,14 +68,8 @@ namespace ProjectSpecPrint.Tests
                         }
                     }
                 };
-                timer.Start();
-                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
-                catch (Exception ex) { error = error ?? ex; }
-                timer.Dispose();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.Start();
-            Assert.True(ui.Join(TimeSpan.FromSeconds(120)), "the program did not end");
+                return new[] { timer };
+            }, ex => error = error ?? ex);
             if (error != null)
                 throw new Exception("start " + function + " failed", error);
             Assert.True(seen, "no " + typeof(T).Name + " was shown");

@@ -102,7 +102,7 @@ namespace ProjectSpecPrint.Tests
             Exception error = null;
             int next = 0, ticks = 0, stable = 0;
             Form last = null;
-            Thread ui = new Thread(() =>
+            RunMain(120, () =>
             {
                 System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 };
                 timer.Tick += delegate
@@ -130,14 +130,8 @@ namespace ProjectSpecPrint.Tests
                         catch (Exception ex) { error = error ?? new Exception("step " + step.Name + " failed", ex); }
                     }));
                 };
-                timer.Start();
-                try { typeof(MainForm).Assembly.EntryPoint.Invoke(null, null); }
-                catch (Exception ex) { error = error ?? ex; }
-                timer.Dispose();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.Start();
-            Assert.True(ui.Join(TimeSpan.FromSeconds(120)), "the program did not end");
+                return new[] { timer };
+            }, ex => error = error ?? ex);
             if (error != null)
                 throw new Exception("the picker's script failed", error);
             Assert.Equal(steps.Length, next);
