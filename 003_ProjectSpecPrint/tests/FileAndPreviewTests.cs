@@ -39,13 +39,6 @@ namespace ProjectSpecPrint.Tests
             return Regex.Matches(File.ReadAllText(file), @"/Type\s*/Page(?!s)").Count;
         }
 
-        /// <summary>The folder CUPS-PDF prints into: ~/PDF of the job's owner (this process's user).</summary>
-        static string PrintFolder()
-        {
-            string entry = File.ReadLines("/etc/passwd").First(l => l.StartsWith(Environment.UserName + ":"));
-            return Path.Combine(entry.Split(':')[5], "PDF");
-        }
-
         static string[] Reports(MainForm f)
         {
             return Get<ReportList>(f, "_reportList").Items.Cast<object>().Select(i => i.ToString()).ToArray();
@@ -233,8 +226,7 @@ namespace ProjectSpecPrint.Tests
         public void Preview_RendersNavigatesFindsPrintsExportsAndReturnsToTheDesigner()
         {
             AppSettings.SaveList(AppGlobal.recentReports, new ArrayList { _template + "*Price Report" }, false);
-            string printed = PrintFolder();
-            string[] before = Directory.Exists(printed) ? Directory.GetFiles(printed) : new string[0];
+            string[] before = Pdfs();
             string[] newPdfs = new string[0];
             int pages = 0;
             Run("2", f =>
@@ -321,16 +313,15 @@ namespace ProjectSpecPrint.Tests
                 Assert.False(File.Exists(Path.Combine(_work, "Excel.xls")));
 
                 // the printed PDF appears in the print folder
-                for (int i = 0; i < 100 && newPdfs.Length == 0; i++)
+                for (int i = 0; i < 100 && (newPdfs.Length == 0 || !QueueEmpty()); i++)
                 {
                     Thread.Sleep(200);
-                    newPdfs = Directory.Exists(printed) ? Directory.GetFiles(printed).Except(before).ToArray() : new string[0];
+                    newPdfs = Pdfs().Except(before).ToArray();
                 }
             });
             try
             {
                 Assert.Single(newPdfs);
-                Thread.Sleep(500);
                 Assert.Equal(pages, PdfPages(newPdfs[0]));
             }
             finally

@@ -50,6 +50,23 @@ namespace ProjectSpecPrint.Tests
                 Path.Combine(Dir, sif), templates, function));
         }
 
+        /// <summary>The PDFs in the folder CUPS-PDF prints into: ~/PDF of the job's owner (the passwd home, not $HOME).</summary>
+        protected static string[] Pdfs()
+        {
+            string entry = File.ReadLines("/etc/passwd").First(l => l.StartsWith(Environment.UserName + ":"));
+            string folder = Path.Combine(entry.Split(':')[5], "PDF");
+            return Directory.Exists(folder) ? Directory.GetFiles(folder, "*.pdf") : new string[0];
+        }
+
+        /// <summary>CUPS-PDF writes a file while its job runs: the file is whole once the queue is empty.</summary>
+        protected static bool QueueEmpty()
+        {
+            var lpstat = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("lpstat", "-o") { UseShellExecute = false, RedirectStandardOutput = true });
+            string jobs = lpstat.StandardOutput.ReadToEnd();
+            lpstat.WaitForExit();
+            return jobs.Trim() == "";
+        }
+
         /// <summary>
         /// Runs Program.Main on a UI thread with the timers that drive it (made and started on that
         /// thread, disposed when Main returns); what Main throws goes to failed.

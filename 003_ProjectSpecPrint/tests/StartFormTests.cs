@@ -203,18 +203,6 @@ namespace ProjectSpecPrint.Tests
             return On<StartForm>("tab " + index, f => Get<TabControl>(f, "tabControl1").SelectedIndex = index);
         }
 
-        /// <summary>Where cups-pdf writes: ~/PDF of the job's owner (the passwd home, not $HOME).</summary>
-        static string PdfFolder()
-        {
-            string line = File.ReadAllLines("/etc/passwd").First(l => l.StartsWith(Environment.UserName + ":"));
-            return Path.Combine(line.Split(':')[5], "PDF");
-        }
-
-        static string[] Pdfs()
-        {
-            return Directory.Exists(PdfFolder()) ? Directory.GetFiles(PdfFolder(), "*.pdf") : new string[0];
-        }
-
         [Theory]
         [InlineData("1")]
         [InlineData("2")]  // function 2 with no recent report opens the picker
@@ -224,7 +212,7 @@ namespace ProjectSpecPrint.Tests
             string[] before = Pdfs();
             string[] printed = null;
             Run(Choose("Price Report"), Click("Print"),
-                On<StartForm>("back in the picker", f => { }, f => (printed = Pdfs().Except(before).ToArray()).Length > 0),
+                On<StartForm>("back in the picker", f => { }, f => (printed = Pdfs().Except(before).ToArray()).Length > 0 && QueueEmpty()),
                 Cancel());
             try
             {
