@@ -36,12 +36,6 @@ namespace ProjectSpecPrint.Tests
             Run("3", script, true);
         }
 
-        /// <summary>Raises a control's event through its protected On… method, as Windows Forms does.</summary>
-        static void Raise(Control c, string on, EventArgs e)
-        {
-            c.GetType().GetMethod(on, Any, null, new[] { e.GetType() }, null).Invoke(c, new object[] { e });
-        }
-
         /// <summary>The next dialog is the expression editor: the expression is typed and OK clicked.</summary>
         void AnswerExpression(string expression)
         {
@@ -105,6 +99,15 @@ namespace ProjectSpecPrint.Tests
             Point c = In(f, type, dx), p = f.Designer.PointToScreen(c);
             Raise(f.Designer, "OnDragDrop", new DragEventArgs(new DataObject(lb), 0, p.X, p.Y, DragDropEffects.Move, DragDropEffects.Move));
             return f.Designer.HitTest(c.X, c.Y).SectionX;
+        }
+
+        /// <summary>Clicks a field tool and drags in a section its rules forbid: the field is refused with a warning naming the section.</summary>
+        void Refused(MainForm f, string tool, SectionTypeEnum type, int dx)
+        {
+            Click(f, tool);
+            Answer(DialogResult.OK);
+            Drag(f, type, dx);
+            Assert.Contains("cannot be placed in " + type + " section.", _shown.Last());
         }
 
         static Field Field(MainForm f, string name)
@@ -184,10 +187,7 @@ namespace ProjectSpecPrint.Tests
                 Assert.True(fld.Calculated);
                 // a calculated Sum() is currency, and refused in Detail with the warning
                 AnswerExpression("Sum(Quantity)");
-                Click(f, "rbtnFieldCalculated");
-                Answer(DialogResult.OK);
-                Drag(f, SectionTypeEnum.Detail, 100);
-                Assert.Contains("cannot be placed in Detail section.", _shown.Last());
+                Refused(f, "rbtnFieldCalculated", SectionTypeEnum.Detail, 100);
                 Assert.DoesNotContain(r.Fields, o => o.Text == "Sum(Quantity)");
                 AnswerExpression("Sum(Quantity)");
                 Click(f, "rbtnFieldCalculated");
@@ -195,10 +195,7 @@ namespace ProjectSpecPrint.Tests
                 Assert.Equal("Sum(Quantity)", fld.Text);
                 Assert.Equal("Currency", fld.Format);
                 // a bar code only in Detail
-                Click(f, "rbtnFieldBarCode/Enterprise_Code");
-                Answer(DialogResult.OK);
-                Drag(f, SectionTypeEnum.Header, 2);
-                Assert.Contains("cannot be placed in Header section.", _shown.Last());
+                Refused(f, "rbtnFieldBarCode/Enterprise_Code", SectionTypeEnum.Header, 2);
                 Click(f, "rbtnFieldBarCode/Enterprise_Code");
                 Assert.Equal(BarCodeEnum.Code39, Drag(f, SectionTypeEnum.Detail, 100).BarCode);
 
@@ -211,10 +208,7 @@ namespace ProjectSpecPrint.Tests
                 Click(f, "rbtnFieldUnboundPicture");
                 Assert.Equal(png, Drag(f, SectionTypeEnum.Header, 400).Picture);
                 // bound pictures: their names, and their scripts in the section's OnPrint; Complete only in Detail
-                Click(f, "rbtnFieldBoundPicture/Complete");
-                Answer(DialogResult.OK);
-                Drag(f, SectionTypeEnum.Header, 500);
-                Assert.Contains("cannot be placed in Header section.", _shown.Last());
+                Refused(f, "rbtnFieldBoundPicture/Complete", SectionTypeEnum.Header, 500);
                 Assert.Null(r.Fields["CompletePicture"]);
                 Assert.DoesNotContain("CompletePicture", r.Sections.Header.OnPrint ?? "");
                 Click(f, "rbtnFieldBoundPicture/Complete");
@@ -240,20 +234,14 @@ namespace ProjectSpecPrint.Tests
                 Click(f, "rbtnFieldSubReport/Price Report");
                 Assert.Equal("Price Report", Drag(f, SectionTypeEnum.PageFooter, 200).Subreport.ReportName);
                 // the record counter: only in Detail, with its OnOpen and OnPrint lines
-                Click(f, "rbtnRecordPerPage");
-                Answer(DialogResult.OK);
-                Drag(f, SectionTypeEnum.Header, 500);
-                Assert.Contains("cannot be placed in Header section.", _shown.Last());
+                Refused(f, "rbtnRecordPerPage", SectionTypeEnum.Header, 500);
                 Assert.DoesNotContain("RecordPerPage1", r.OnOpen ?? "");
                 Click(f, "rbtnRecordPerPage");
                 Assert.Equal("RecordPerPage1", Drag(f, SectionTypeEnum.Detail, 150).Name);
                 Assert.Contains("RecordPerPage1.Value = 0 ", r.OnOpen);
                 Assert.Contains("RecordPerPage1.Value = RecordPerPage1.Value  + 1 ", r.Sections.Detail.OnPrint);
                 // the item number: only in Detail, with its Header and Detail scripts
-                Click(f, "rbtnItemNumber");
-                Answer(DialogResult.OK);
-                Drag(f, SectionTypeEnum.PageFooter, 300);
-                Assert.Contains("cannot be placed in PageFooter section.", _shown.Last());
+                Refused(f, "rbtnItemNumber", SectionTypeEnum.PageFooter, 300);
                 Click(f, "rbtnItemNumber");
                 Assert.Equal(AppGlobal.ItemLineNumber, Drag(f, SectionTypeEnum.Detail, 350).Name);
                 Assert.Contains("Item.Text =  _cnt", r.Sections.Detail.OnFormat);
@@ -491,7 +479,7 @@ namespace ProjectSpecPrint.Tests
             Run(f =>
             {
                 ReportList list = Get<ReportList>(f, "_reportList");
-                Func<string[]> names = () => list.Items.Cast<object>().Select(o => o.ToString()).ToArray();
+                Func<string[]> names = () => Texts(list.Items);
                 // a new report: the SIF's data source, the five sections, the default style
                 Click(f, "rbtnNewReport");
                 C1Report n = f.Designer.Report;
@@ -595,7 +583,7 @@ namespace ProjectSpecPrint.Tests
             Run(f =>
             {
                 ReportList list = Get<ReportList>(f, "_reportList");
-                Func<string[]> names = () => list.Items.Cast<object>().Select(o => o.ToString()).ToArray();
+                Func<string[]> names = () => Texts(list.Items);
                 MouseDrag(list, 1, 0);
                 Assert.Equal(new[] { "Price Report", "Line Item Listing" }, names());
                 Assert.Equal("Price Report", f.Designer.Report.ReportName);

@@ -41,7 +41,7 @@ namespace ProjectSpecPrint.Tests
 
         static string[] Reports(MainForm f)
         {
-            return Get<ReportList>(f, "_reportList").Items.Cast<object>().Select(i => i.ToString()).ToArray();
+            return Texts(Get<ReportList>(f, "_reportList").Items);
         }
 
         static RibbonItem Recent(MainForm f, string file)

@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -40,6 +41,36 @@ namespace ProjectSpecPrint.Tests
             else if (File.Exists(IniPath))
                 File.Delete(IniPath);
             Directory.Delete(_work, true);
+        }
+
+        protected const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
+
+        protected static T Get<T>(object o, string field)
+        {
+            return (T)o.GetType().GetField(field, Any).GetValue(o);
+        }
+
+        protected static void Call(object o, string method, params object[] args)
+        {
+            o.GetType().GetMethod(method, Any, null, args.Select(a => a.GetType()).ToArray(), null).Invoke(o, args);
+        }
+
+        /// <summary>Raises a control's event through its protected On… method, as Windows Forms does.</summary>
+        protected static void Raise(Control c, string on, EventArgs e)
+        {
+            c.GetType().GetMethod(on, Any, null, new[] { e.GetType() }, null).Invoke(c, new object[] { e });
+        }
+
+        protected static string[] Texts(IEnumerable items)
+        {
+            return items.Cast<object>().Select(i => i.ToString()).ToArray();
+        }
+
+        /// <summary>In Mono's file dialog, the file name is typed and Open/Save clicked, as a user would.</summary>
+        protected static void TypeFileName(Form dialog, string path)
+        {
+            dialog.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle != ComboBoxStyle.DropDownList).Text = path;
+            dialog.Controls.OfType<Button>().First(b => b.Text == "Open" || b.Text == "Save").PerformClick();
         }
 
         /// <summary>PSwin4.ini naming the example SIF, the template folder and the function.</summary>
@@ -96,8 +127,6 @@ namespace ProjectSpecPrint.Tests
     /// </summary>
     public abstract class ProgramHarness : ProgramScratch
     {
-        protected const BindingFlags Any = BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance;
-
         protected readonly Queue<Action<Form>> _answers = new Queue<Action<Form>>();
         protected readonly List<string> _shown = new List<string>();  // caption and text of every dialog shown
 
@@ -108,16 +137,6 @@ namespace ProjectSpecPrint.Tests
         protected static IEnumerable<Control> All(Control c)
         {
             return c.Controls.Cast<Control>().SelectMany(k => new[] { k }.Concat(All(k)));
-        }
-
-        protected static T Get<T>(object o, string field)
-        {
-            return (T)o.GetType().GetField(field, Any).GetValue(o);
-        }
-
-        protected static void Call(object o, string method, params object[] args)
-        {
-            o.GetType().GetMethod(method, Any, null, args.Select(a => a.GetType()).ToArray(), null).Invoke(o, args);
         }
 
         protected static IEnumerable<RibbonItem> Items(MainForm f)
@@ -145,11 +164,7 @@ namespace ProjectSpecPrint.Tests
         /// <summary>The next dialog is a file dialog: the file name is typed and Open/Save clicked.</summary>
         protected void AnswerFile(string path)
         {
-            _answers.Enqueue(f =>
-            {
-                f.Controls.OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle != ComboBoxStyle.DropDownList).Text = path;
-                f.Controls.OfType<Button>().First(b => b.Text == "Open" || b.Text == "Save").PerformClick();
-            });
+            _answers.Enqueue(f => TypeFileName(f, path));
         }
 
         protected static string DialogText(Form f)

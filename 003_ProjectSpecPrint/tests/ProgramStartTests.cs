@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Threading;
 using System.Windows.Forms;
 using ProjectSpecPrint.Util;
 using SifDataBase;
@@ -25,11 +24,6 @@ namespace ProjectSpecPrint.Tests
 
         public ProgramStartTests() : base("psp-test-")
         {
-        }
-
-        static string[] Texts(IEnumerable items)
-        {
-            return items.Cast<object>().Select(i => i.ToString()).ToArray();
         }
 
         /// <summary>

@@ -3,8 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
-using System.Threading;
 using System.Windows.Forms;
 using ProjectSpecPrint.Util;
 using Xunit;
@@ -51,7 +49,7 @@ namespace ProjectSpecPrint.Tests
 
         static bool Shown(Form f)
         {
-            return (bool)typeof(Form).GetField("shown_raised", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
+            return (bool)typeof(Form).GetField("shown_raised", Any).GetValue(f);
         }
 
         static Step On<T>(string name, Action<T> act, Func<T, bool> ready = null) where T : Form
@@ -73,22 +71,7 @@ namespace ProjectSpecPrint.Tests
         {
             if (f.GetType().Name != "MessageBoxForm")
                 return null;
-            return (string)f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(f);
-        }
-
-        static T Get<T>(object o, string field)
-        {
-            return (T)o.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
-        }
-
-        static void Call(object o, string method, params object[] args)
-        {
-            o.GetType().GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(o, args);
-        }
-
-        static string[] Texts(IEnumerable items)
-        {
-            return items.Cast<object>().Select(i => i.ToString()).ToArray();
+            return (string)f.GetType().GetField("msgbox_text", Any).GetValue(f);
         }
 
         /// <summary>
@@ -162,11 +145,6 @@ namespace ProjectSpecPrint.Tests
             return _templates + "\\Standard.xml*" + report;
         }
 
-        static StartForm Picker()
-        {
-            return Application.OpenForms.OfType<StartForm>().First();
-        }
-
         /// <summary>Clicks "Open Template..."; Answer then chooses the file in the dialog.</summary>
         static Step OpenTemplate(string file)
         {
@@ -176,26 +154,12 @@ namespace ProjectSpecPrint.Tests
         static Step Answer(string file)
         {
             // Mono's dialog lists its folder on a thread of its own, which fails if the dialog closes first
-            return new Step { Name = "choose " + file, Ready = f => f.Text == "Open report template file" && Listed(), Act = f =>
-                {
-                    // typed into the file name box, then Open, as a user would (Mono's own dialog)
-                    OpenFileDialog dialog = Get<OpenFileDialog>(Picker(), "fileDlg");
-                    ((ComboBox)typeof(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dialog)).Text = file;
-                    ((Button)typeof(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dialog)).PerformClick();
-                } };
-        }
-
-        static bool Listed()
-        {
-            object vfs = typeof(FileDialog).GetField("vfs", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(Get<OpenFileDialog>(Picker(), "fileDlg"));
-            Thread worker = (Thread)vfs.GetType().GetField("worker", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(vfs);
-            return worker == null || !worker.IsAlive;
+            return new Step { Name = "choose " + file, Ready = f => f.Text == "Open report template file" && !MonoFileDialog.Listing(f), Act = f => TypeFileName(f, file) };
         }
 
         static void MouseDown(Control c, int x, int y, MouseButtons button = MouseButtons.Left)
         {
-            typeof(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic | BindingFlags.Instance)
-                .Invoke(c, new object[] { new MouseEventArgs(button, 1, x, y, 0) });
+            Raise(c, "OnMouseDown", new MouseEventArgs(button, 1, x, y, 0));
         }
 
         static Step Tab(int index)
@@ -321,7 +285,7 @@ namespace ProjectSpecPrint.Tests
                     Assert.Equal(1, templates.Items.Count);
                     MouseDown(templates, 5, 5, MouseButtons.Right);
                     ContextMenuStrip menu = templates.ContextMenuStrip;
-                    typeof(ToolStrip).GetMethod("OnItemClicked", BindingFlags.NonPublic | BindingFlags.Instance)
+                    typeof(ToolStrip).GetMethod("OnItemClicked", Any)
                         .Invoke(menu, new object[] { new ToolStripItemClickedEventArgs(menu.Items[0]) });
                     Assert.Empty(templates.Items);
                 }),
