@@ -115,6 +115,7 @@ namespace ProjectSpecPrint
             {
                 UserPreferences state = new UserPreferences(_owner);
                 ProjectSpecPrint.Util.AppSettings.LoadObject("preferences", state);
+                return true;
             }
             catch { }
             return false;

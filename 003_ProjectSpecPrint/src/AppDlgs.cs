@@ -18,18 +18,20 @@ namespace ProjectSpecPrint
 
         public static string OpenFiles(string Title, string FileName)
         {
-            OpenFileDialog dlg = new OpenFileDialog();
-            dlg.Title = Title;
-            // A null name falls back to the *.xml pattern.
-            dlg.FileName = (FileName == null) ? _defFile : FileName;
-            dlg.Filter = _fileFilter;
-            dlg.InitialDirectory = _InitDir;
-            dlg.DefaultExt = _defExt;
-            // Both cancel and an empty name return null.
-            if (dlg.ShowDialog() != DialogResult.OK || dlg.FileName.Length == 0)
-                return null;
+            using (OpenFileDialog dlg = new OpenFileDialog())
+            {
+                dlg.Title = Title;
+                // A null name falls back to the *.xml pattern.
+                dlg.FileName = (FileName == null) ? _defFile : FileName;
+                dlg.Filter = _fileFilter;
+                dlg.InitialDirectory = _InitDir;
+                dlg.DefaultExt = _defExt;
+                // Both cancel and an empty name return null.
+                if (dlg.ShowDialog() != DialogResult.OK || dlg.FileName.Length == 0)
+                    return null;
 
-            return dlg.FileName;
+                return dlg.FileName;
+            }
         }
 
         public static string SaveFile(string title)

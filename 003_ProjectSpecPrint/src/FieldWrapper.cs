@@ -30,7 +30,7 @@ namespace ProjectSpecPrint
 		public static object Create(Field field)
 		{
             // check for specific field types
-            if (field.Tag == "Gradient")
+            if (field.Tag as string == "Gradient")
             {
                 return field;
             }
@@ -70,8 +70,8 @@ namespace ProjectSpecPrint
                 return new LineField(field);
             }
             else if (field.Text != null && field.Text.Length > 0 &&
-                field.Tag != "Gradient" &&
-                field.Tag != AppGlobal.ItemLineTag)
+                field.Tag as string != "Gradient" &&
+                field.Tag as string != AppGlobal.ItemLineTag)
 			{
 
                 if (!field.Calculated)

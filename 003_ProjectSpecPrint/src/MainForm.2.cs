@@ -35,6 +35,8 @@ namespace ProjectSpecPrint
 		/// </summary>
 		private void DoDeleteFields()
 		{
+			// The undo state is saved first, so undo brings back the fields with their scripts.
+			_designer.UndoStack.SaveState();
 			string scr;
 			foreach (Field f in this._designer.SelectedFields)
 			{
@@ -123,9 +125,6 @@ namespace ProjectSpecPrint
 			}
 			_designer.Report.Sections.Detail.OnPrint = scr;
 
-			// The scripts are already rewritten by this point, and the undo state is saved just
-			// before the clipboard delete.
-			_designer.UndoStack.SaveState();
 			_dirty = true;
 			_designer.ClipboardHandler.Delete();
 
@@ -714,12 +713,11 @@ namespace ProjectSpecPrint
 			Cursor = Cursors.WaitCursor;
 			ShowStatus(string.Format("Exporting '{0}' to '{1}'...", _designer.Report.ReportName, fileName));
 
+			// Exporting may rewrite ReportDefinition, so the definition is restored afterwards,
+			// also when the export fails, to keep the designed report unchanged.
+			string oldDef = _designer.Report.ReportDefinition;
 			try
 			{
-				// Exporting may rewrite ReportDefinition, so the definition is restored afterwards
-				// to keep the designed report unchanged.
-				string oldDef = _designer.Report.ReportDefinition;
-
 				ExportProvider provider = null;
 				foreach (ExportProvider p in ExportProviders.RegisteredProviders)
 				{
@@ -738,8 +736,6 @@ namespace ProjectSpecPrint
 					exp.ShowOptions = this._showExportOptions;
 					exp.Export(fileName);
 				}
-				if (_designer.Report.ReportDefinition != oldDef)
-					_designer.Report.ReportDefinition = oldDef;
 			}
 			catch (Exception ex)
 			{
@@ -747,6 +743,8 @@ namespace ProjectSpecPrint
 			}
 			finally
 			{
+				if (_designer.Report.ReportDefinition != oldDef)
+					_designer.Report.ReportDefinition = oldDef;
 				ShowStatus("Ready");
 			}
 			Cursor = Cursors.Default;

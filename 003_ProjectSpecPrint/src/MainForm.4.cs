@@ -420,6 +420,7 @@ namespace ProjectSpecPrint
                         break;
                     }
                 }
+                _reportList.UpdateIcons();
             }
             else if (btnField == this.rbtnFieldPageBreak)
             {
@@ -703,8 +704,8 @@ namespace ProjectSpecPrint
             fld.CanGrow = true;
             bool bSelect = false;
             // Detail fields are refused in Header, Footer, PageHeader and PageFooter. General
-            // fields are refused in Detail and PageHeader. A refused field is never added, but
-            // alignment and the duplicate check below still run.
+            // fields are refused in Detail and PageHeader. A refused field is never added, and
+            // alignment and the duplicate check below run only for an added field, the selection.
             if (_DragDetailField)
             {
                 if (hti.Section.Name == "Header" || hti.Section.Name == "Footer" || hti.Section.Name == "PageHeader" || hti.Section.Name == "PageFooter")
@@ -734,13 +735,13 @@ namespace ProjectSpecPrint
             {
                 _dirty = true;
                 _designer.SelectedFields = new Field[] { fld };
+                this._designer.AlignSelectedFields(AlignOperationEnum.AlignSameTop);
+                this._designer.AlignSelectedFields(AlignOperationEnum.AlignSameLeft);
             }
-            this._designer.AlignSelectedFields(AlignOperationEnum.AlignSameTop);
-            this._designer.AlignSelectedFields(AlignOperationEnum.AlignSameLeft);
             // This is the same duplicate rule as for created fields, by Text and section, skipping
             // the last field in the collection.
             for (int i = 0; i < _designer.Report.Fields.Count; i++)
-                if (fld.Text == _designer.Report.Fields[i].Text && i != _designer.Report.Fields.Count - 1 && fld.Section == _designer.Report.Fields[i].Section)
+                if (bSelect && fld.Text == _designer.Report.Fields[i].Text && i != _designer.Report.Fields.Count - 1 && fld.Section == _designer.Report.Fields[i].Section)
                     DeleteDublicateField(fld.Text + " has already in " + fld.Section.ToString() + " section.");
         }
         #endregion

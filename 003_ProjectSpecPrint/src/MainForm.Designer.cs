@@ -403,7 +403,6 @@ namespace ProjectSpecPrint
             {
                 OpenFileInternal(fileName);
                 AddRecentFile(fileName);
-                TemplateFileName = fileName;
             }
             catch
             {
@@ -903,9 +902,10 @@ namespace ProjectSpecPrint
             }
 
             Cursor = Cursors.WaitCursor;
+            XmlTextWriter xmlWriter = null;
             try
             {
-                XmlTextWriter xmlWriter = new XmlTextWriter(TemplateFileName, null);
+                xmlWriter = new XmlTextWriter(TemplateFileName, null);
                 xmlWriter.Formatting = Formatting.Indented;
                 xmlWriter.Indentation = 2;
                 xmlWriter.WriteStartDocument();
@@ -931,6 +931,8 @@ namespace ProjectSpecPrint
             }
             finally
             {
+                if (xmlWriter != null)
+                    xmlWriter.Close();
                 Cursor = Cursors.Default;
             }
 
@@ -944,14 +946,14 @@ namespace ProjectSpecPrint
             if (i != -1)
             {
                 // file already in list, move to front
-                object tmp = _recentFiles[0];
-                _recentFiles[0] = _recentFiles[i];
-                _recentFiles[i] = tmp;
+                object tmp = _recentFiles[i];
+                _recentFiles.RemoveAt(i);
+                _recentFiles.Insert(0, tmp);
             }
             else
             {
                 // file not in list, insert at front
-                if (_recentFiles.Count > ProjectSpecPrint.Util.AppUtils.cMaxRecentFilesCount)
+                if (_recentFiles.Count >= ProjectSpecPrint.Util.AppUtils.cMaxRecentFilesCount)
                     _recentFiles.RemoveAt(_recentFiles.Count - 1);
                 _recentFiles.Insert(0, fileName);
             }

@@ -351,10 +351,11 @@ namespace ProjectSpecPrint
             {
                 try
                 {
-                    FileStream fs = new FileStream(fileName, FileMode.Open);
-                    BinaryFormatter bf = new BinaryFormatter();
-                    _htSchema = (Hashtable)bf.Deserialize(fs);
-                    fs.Close();
+                    using (FileStream fs = new FileStream(fileName, FileMode.Open))
+                    {
+                        BinaryFormatter bf = new BinaryFormatter();
+                        _htSchema = (Hashtable)bf.Deserialize(fs);
+                    }
                 }
                 catch
                 {
@@ -375,6 +376,7 @@ namespace ProjectSpecPrint
             Visible = false;
             SaveTempFile(false);
             Close();
+            return true;
         }
 
         // check if we have a schema for the recordset in this report
@@ -480,9 +482,9 @@ namespace ProjectSpecPrint
                     rb.SmallImage = image;
                     rgFields.Items.Add(rb);
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
-                    // silent failure...
+                    AppUtils.Warn(ex.Message, "ProjectSpec Print");
                 }
             }
         }
@@ -675,10 +677,13 @@ namespace ProjectSpecPrint
                 if (sifMaterTable == "SifMaster")
                     break;
             }
-            conn.Close();
         }
         catch (Exception)
         {
+        }
+        finally
+        {
+            conn.Close();
         }
         return sifMaterTable;
     }

@@ -87,7 +87,6 @@ namespace ProjectSpecPrint
         /// </summary>
         [DefaultValue(PictureShowEnum.jbCurrentPageOnly)]
         [Description("A picture show on pages.")]
-        [Editor(typeof(System.Drawing.Design.ImageEditor), typeof(UITypeEditor))]
         public PictureShowEnum PictureShow
         {
             get

@@ -179,7 +179,16 @@ namespace ProjectSpecPrint
             // This overwrites the shared xmlDoc field. lstUserTemplate_SelectedIndexChanged loads
             // its reports from xmlDoc right after calling this overload, so that call must come
             // first and nothing may reload xmlDoc in between.
-            xmlDoc.Load(fileName);
+            try
+            {
+                xmlDoc.Load(fileName);
+            }
+            catch (XmlException)
+            {
+                // a file that is not well-formed XML holds no reports
+                Cursor = Cursors.Default;
+                return null;
+            }
             string[] reports = _reportRender.GetReportInfo(xmlDoc);
             if (reports == null)
             {
@@ -336,6 +345,7 @@ namespace ProjectSpecPrint
                     //after opening the Editor, reset the templates combo
                     int sfi = selectedFileIndex;
                     int ssri = selectedSubReportIndex;
+                    string sf = selectedFile, ssr = selectedSubReport;
                     DefaultTemplates.ClearSelected();
                     defaultReports.Items.Clear();
                     // This lets the clear and its events run before the selection is restored.
@@ -344,6 +354,12 @@ namespace ProjectSpecPrint
                     // sub-reports from the file the editor may have changed.
                     DefaultTemplates.SelectedIndex = sfi;
                     defaultReports.SelectedIndex = ssri;
+                    // A choice from the User or Recent tab is kept; only the Default tab's follows its lists.
+                    if (tabControl1.SelectedIndex != 0)
+                    {
+                        selectedFile = sf;
+                        selectedSubReport = ssr;
+                    }
                     Visible = true;
                 }
                 else
@@ -518,11 +534,9 @@ namespace ProjectSpecPrint
         {
             bool loaded = false;
 
-                // Each call replaces the array, sized to the number of input names. Slots past the
-                // count of files actually loaded stay null, and only the sources from the latest
-                // call are searched on selection.
-                userReportSource = new string[fns.Length];
-                int i = 0;
+                // Each call adds the sources of the files it loads to those of earlier calls, and
+                // all of them are searched on selection.
+                int i = userReportSource == null ? 0 : userReportSource.Length;
                 foreach (string fn in fns)
                 {
                     // Only names containing ".xml" are taken. Names that are missing, unreadable
@@ -560,6 +574,7 @@ namespace ProjectSpecPrint
 
                             lstUserTemplate.Items.Add(fileName);
                             
+                            Array.Resize(ref userReportSource, i + 1);
                             userReportSource[i] = fn;
                             // kept (and saved by Open_Click) only once its reports are found
                             if (!currentUserTemplates.Contains(fn))
@@ -715,7 +730,8 @@ namespace ProjectSpecPrint
 
                         }
 
-                        lstUserReport.Items[0].Selected = true;
+                        if (lstUserReport.Items.Count > 0)
+                            lstUserReport.Items[0].Selected = true;
                         // This resizes both columns, name and source, to fit their content.
                         for (int i = 0; i <= 1; i++)
                         {
@@ -736,12 +752,11 @@ namespace ProjectSpecPrint
         //Check User Reports that if it selected
         private void defaultReports_MouseDown(object sender, MouseEventArgs e)
         {
-            // A click on empty space clears the file too, so the action buttons do nothing until a
-            // new choice is made.
+            // A click on empty space clears the report, so the action buttons do nothing until a
+            // report is chosen again. The template stays chosen.
             if (defaultReports.IndexFromPoint(e.X, e.Y) == -1)
             {
                 defaultReports.ClearSelected();
-                selectedFile = null;
                 selectedSubReport = null;
             }
         }
@@ -768,29 +783,36 @@ namespace ProjectSpecPrint
         private void SaveAsDefault_Click(object sender, EventArgs e)
         {
             this.Cursor = Cursors.WaitCursor;
-            if (browseFiles!=null)
+            try
             {
-                for (int i = 0; i < browseFiles.Length; i++)
+                if (browseFiles!=null)
                 {
-                    string fileName = Path.GetFileName(browseFiles[i]);
-                    // Existing files in the default folder are never overwritten.
-                    if (!File.Exists(DefaultTemplatePath + fileName))
+                    for (int i = 0; i < browseFiles.Length; i++)
                     {
-                        File.Copy(browseFiles[i], DefaultTemplatePath + fileName);
-                        SavedDefault = true;
-                    }                
+                        string fileName = Path.GetFileName(browseFiles[i]);
+                        // Existing files in the default folder are never overwritten.
+                        if (!File.Exists(DefaultTemplatePath + fileName))
+                        {
+                            File.Copy(browseFiles[i], DefaultTemplatePath + fileName);
+                            SavedDefault = true;
+                        }                
+                    }
+                    // browseFiles is cleared so a second click does not try to copy the same files
+                    // again.
+                    browseFiles = null;
                 }
-                // browseFiles is cleared so a second click does not try to copy the same files
-                // again.
-                browseFiles = null;
-            }
 
-            // The selected user template is copied as well, under its own file name, unless one of
-            // that name already exists.
-            if (selectedUserTemplate != null && !File.Exists(DefaultTemplatePath + Path.GetFileName(selectedUserTemplate)))
+                // The selected user template is copied as well, under its own file name, unless one of
+                // that name already exists.
+                if (selectedUserTemplate != null && !File.Exists(DefaultTemplatePath + Path.GetFileName(selectedUserTemplate)))
+                {
+                    File.Copy(selectedUserTemplate, DefaultTemplatePath + Path.GetFileName(selectedUserTemplate));
+                    SavedDefault = true;
+                }
+            }
+            catch (Exception ex)
             {
-                File.Copy(selectedUserTemplate, DefaultTemplatePath + Path.GetFileName(selectedUserTemplate));
-                SavedDefault = true;
+                AppUtils.MsgBox(ex.Message, "ProjectSpec Print");
             }
             Cursor = Cursors.Default;
         }

@@ -153,7 +153,13 @@ namespace ProjectSpecPrint.Tests
                 Assert.Equal(count, f.Designer.Report.Fields.Count);
                 // a general field in the page footer is added
                 Drop(f, "lstShippingInfo", "Ship_City", SectionTypeEnum.PageFooter);
-                Assert.Equal(SectionTypeEnum.PageFooter, Field(f, "sifData_Ship_City1").Section);
+                Field city = Field(f, "sifData_Ship_City1");
+                Assert.Equal(SectionTypeEnum.PageFooter, city.Section);
+                // a refused field asks nothing more and leaves the selection, even when its text is in that section
+                Field(f, "fldPage").Text = "Tag_1";
+                Answer(DialogResult.OK);
+                Drop(f, "lstDetailTagging", "Tag_1", SectionTypeEnum.PageFooter);
+                Assert.Same(city, Field(f, "sifData_Ship_City1"));
                 // a field already in the section asks first: No takes it out again, Yes keeps it
                 Answer(DialogResult.No);
                 Drop(f, "lstDetailPart", "Part_Number", SectionTypeEnum.Detail, 400);
@@ -336,11 +342,21 @@ namespace ProjectSpecPrint.Tests
                 AnswerFile(png);
                 Click(f, "rbtnFieldUnboundPicture");
                 string name = Drag(f, SectionTypeEnum.Header, 400).Name;
+                Click(f, "rbtnFieldGradient");
+                string gradient = Drag(f, SectionTypeEnum.Header, 200).Name;
+                Click(f, "rbtnItemNumber");
+                Drag(f, SectionTypeEnum.Detail, 350);
                 Click(f, "rbtnSave");
                 File.Delete(png);
                 AnswerFile(template);
                 Click(f, "rbtnOpen");
                 Assert.IsAssignableFrom<Image>(f.Designer.Report.Fields[name].Picture);
+                // read back, a gradient and the item number show in the property grid as when made
+                PropertyGrid grid = Get<PropertyGrid>(f, "_propGrid");
+                f.Designer.SelectedFields = new[] { f.Designer.Report.Fields[gradient] };
+                Assert.IsType<C1.C1Report.CustomFields.Gradient>(grid.SelectedObject);
+                f.Designer.SelectedFields = new[] { f.Designer.Report.Fields[AppGlobal.ItemLineNumber] };
+                Assert.IsType<ItemLineNumberField>(grid.SelectedObject);
             });
         }
 
@@ -360,6 +376,9 @@ namespace ProjectSpecPrint.Tests
                 Assert.IsType<SectionField>(grid.SelectedObject);
                 Pick(f, null);
                 Assert.IsType<ReportInfor>(grid.SelectedObject);
+                // the background picture's page setting is picked from its values, not with a picture editor
+                object picture = TypeDescriptor.GetProperties(grid.SelectedObject)["BackgroundPicture"].GetValue(grid.SelectedObject);
+                Assert.Null(TypeDescriptor.GetProperties(picture)["PictureShow"].GetEditor(typeof(System.Drawing.Design.UITypeEditor)));
                 // an edit in the grid changes the report
                 Pick(f, SectionTypeEnum.PageHeader, 100, 8);
                 TypeDescriptor.GetProperties(grid.SelectedObject)["Text"].SetValue(grid.SelectedObject, "Part No.");

@@ -72,7 +72,7 @@ namespace ProjectSpecPrint.Tests
                 Assert.Equal(copy, AppSettings.LoadList(AppGlobal.recentFiles)[0]);
                 Assert.NotNull(Recent(f, copy));
 
-                // Open cancelled, or of a file without reports (its message), keeps the template and its name
+                // Open cancelled, or of a file without reports (its message, from the dialog or the recent files), keeps the template and its name
                 _answers.Enqueue(d => d.Controls.OfType<Button>().First(b => b.Text == "Cancel").PerformClick());
                 Click(f, "rbtnOpen");
                 File.WriteAllText(empty, "<Reports />");
@@ -80,6 +80,9 @@ namespace ProjectSpecPrint.Tests
                 Answer(DialogResult.OK);
                 Click(f, "rbtnOpen");
                 Assert.Contains("Cannot find any reports in '" + empty + "'", _shown.Last());
+                Assert.Equal(2, Reports(f).Length);
+                Answer(DialogResult.OK);
+                Recent(f, empty).PerformClick();
                 Assert.Equal(2, Reports(f).Length);
                 Click(f, "rbtnSave");
                 Assert.Contains("Copy.xml", f.Text);

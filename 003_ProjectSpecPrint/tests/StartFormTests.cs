@@ -232,12 +232,16 @@ namespace ProjectSpecPrint.Tests
         [Fact]
         public void DefaultTab_ClickOnEmptySpaceClearsTheChoice_AndAGoneTemplateGivesItsMessage()
         {
+            File.WriteAllText(Path.Combine(_templates, "Broken.xml"), "<Reports>");   // not listed
             Run(On<StartForm>("click below the templates and the reports", f =>
                 {
                     ListBox templates = Get<ListBox>(f, "DefaultTemplates"), reports = Get<ListBox>(f, "defaultReports");
+                    Assert.Equal(new[] { "Standard" }, Texts(templates.Items));
                     MouseDown(reports, 5, 150);
                     Assert.Equal(-1, reports.SelectedIndex);
                     Assert.Null(Get<string>(f, "selectedSubReport"));
+                    reports.SelectedIndex = 0;   // the template is still chosen
+                    Assert.NotNull(Get<string>(f, "selectedFile"));
                     MouseDown(templates, 5, 150);
                     Assert.Equal(-1, templates.SelectedIndex);
                     Assert.Empty(reports.Items);
@@ -271,6 +275,37 @@ namespace ProjectSpecPrint.Tests
                 On<StartForm>("not twice", f => Assert.Equal(1, Get<ListView>(f, "lstUserTemplate").Items.Count)),
                 Cancel());
             Assert.Equal(new[] { mine }, AppSettings.LoadList("userTemplate").Cast<string>());
+        }
+
+        [Fact]
+        public void UserTab_EachTemplateShowsItsOwnReports_EditKeepsTheChoice_AndReportsThatFailAreNotListed()
+        {
+            string mine = Path.Combine(_work, "Mine.xml"), other = Path.Combine(_work, "Other.xml"),
+                upper = Path.Combine(_work, "Upper.XML"), broken = Path.Combine(_work, "Broken.xml");
+            File.Copy(_template, mine);
+            File.WriteAllText(other, File.ReadAllText(_template).Replace("Price Report", "Other Report"));
+            File.Copy(_template, upper);
+            File.WriteAllText(broken, File.ReadAllText(_template).Replace(" Left=\"", " Left=\"x"));
+            AppSettings.SaveList("userTemplate", new ArrayList { mine }, false);
+            Func<string, Step> choose = name => On<StartForm>("choose " + name, f =>
+            {
+                foreach (ListViewItem item in Get<ListView>(f, "lstUserTemplate").Items)
+                    item.Selected = item.Text == name;
+            });
+            // Upper.XML is not taken
+            Run(Tab(1), OpenTemplate(other), Answer(other), OpenTemplate(upper), Answer(upper),
+                choose("Other"), choose("Mine"),
+                On<StartForm>("Mine's reports", f =>
+                {
+                    Assert.Equal(new[] { "Line Item Listing", "Price Report" }, Get<ListView>(f, "lstUserReport").Items.Cast<ListViewItem>().Select(i => i.Text));
+                    Assert.Equal(mine, Get<string>(f, "selectedFile"));
+                }),
+                Click("Edit"), On<MainForm>("designer", f => f.Close()),
+                On<StartForm>("Mine still chosen", f => Assert.Equal(mine, Get<string>(f, "selectedFile"))),
+                OpenTemplate(broken), Answer(broken),   // listed first, and chosen as it is added
+                Message("Failed to load report '"), Message("Failed to load report '"),
+                On<StartForm>("none listed", f => Assert.Empty(Get<ListView>(f, "lstUserReport").Items)),
+                Cancel());
         }
 
         [Fact]

@@ -236,7 +236,6 @@ namespace C1.C1Report
                 PropertyInfo p = o.GetType().GetProperty(a.Name);
                 if (p == null || !p.CanWrite || p.GetSetMethod() == null || s_skip.Contains(p.Name)) continue;
                 object v = FromText(a.Value, p.PropertyType);
-                if (p.Name == "Tag" && v is string s) v = string.Intern(s);
                 p.SetValue(o, v, null);
             }
             foreach (XmlNode n in e.ChildNodes)
