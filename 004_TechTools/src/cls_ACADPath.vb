@@ -167,8 +167,9 @@ Public Class cls_ACADPath
                     suffix = "x64"
                 End If
 
-                ' Nothing is changed for a release unless its machine-wide key exists.
-                If Not regKey1 Is Nothing Then
+                ' Nothing is changed for a release unless its machine-wide key exists and the user
+                ' has a Profiles key for it, which AutoCAD writes when the user first starts it.
+                If Not regKey1 Is Nothing AndAlso Not regKey2 Is Nothing Then
                     ' Each entry matches just one of these tests, which picks the plug-in file and
                     ' the folder read from the ini. R20.0 and R20.1 share PSPlace20 and the 2015
                     ' folder, and "R18." covers R18.0 to R18.2.
@@ -202,6 +203,7 @@ Public Class cls_ACADPath
                     ' regKey2 is opened read-only here just to list the profiles. Inside the loop
                     ' it is reopened writable on each profile's General key.
                     Dim rkeys As String() = regKey2.GetSubKeyNames
+                    regKey2.Close()
                     For Each regk As String In rkeys
                         If Processor = "x86" Then
                             regKey2 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32).OpenSubKey(regkey & "\\" & regk & "\\" & "General", True)
@@ -248,6 +250,8 @@ Public Class cls_ACADPath
                                 End If
                             End If
                         End If
+                        regKey2.Close()
+                        If Not regkey3 Is Nothing Then regkey3.Close()
                     Next
 
                     If Processor = "x86" Then
@@ -266,12 +270,12 @@ Public Class cls_ACADPath
                     ' added here.
                     regkey4.SetValue("LOADER", foldername & "\" & psplacename, RegistryValueKind.String)
                 End If
-                ' Keys stay Nothing when the release key is missing. The empty Catch stops that
-                ' from ending the loop over entries.
+                ' Keys stay Nothing when the release key is missing, so only the opened ones are
+                ' closed.
                 Try
-                    regkey4.Close()
-                    regKey1.Close()
-                    regKey2.Close()
+                    If Not regkey4 Is Nothing Then regkey4.Close()
+                    If Not regKey1 Is Nothing Then regKey1.Close()
+                    If Not regKey2 Is Nothing Then regKey2.Close()
                 Catch ex As Exception
 
                 End Try
@@ -315,8 +319,10 @@ Public Class cls_ACADPath
                     regKey2 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry64).OpenSubKey(profilekey)
                 End If
 
-                If Not regKey1 Is Nothing Then
+                ' A release the user has never started has no Profiles key and no profile.
+                If Not regKey1 Is Nothing AndAlso Not regKey2 Is Nothing Then
                     Dim rkeys As String() = regKey2.GetSubKeyNames
+                    regKey2.Close()
                     For Each regk As String In rkeys
                         If Processor = "x86" Then
                             regKey2 = RegistryKey.OpenBaseKey(RegistryHive.CurrentUser, RegistryView.Registry32).OpenSubKey(profilekey & "\\" & regk & "\\" & "General")
@@ -346,11 +352,14 @@ Public Class cls_ACADPath
                             If profilekey.Contains("R19.") Then
                                 R19 = True
                             End If
+                            regKey2.Close()
 
 
                         End If
                     Next
                 End If
+                If Not regKey1 Is Nothing Then regKey1.Close()
+                If Not regKey2 Is Nothing Then regKey2.Close()
 
             Next
 

@@ -125,8 +125,8 @@ Public Class frmMain
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' DoWork sets ToolStripProgressBar1.Value from the worker thread. With this check off,
-        ' that write raises no InvalidOperationException.
+        ' DoWork resets ToolStripProgressBar1.Value through Invoke, so the worker thread writes
+        ' no control itself.
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
         refreshbtn()
         inipaths()
@@ -160,7 +160,7 @@ Public Class frmMain
         ' PSSymbolsPointer.ini.
         cats = ReadINI(myinipath, "PSCatalogsInstalledINI", "PATH", path_progdata & "\LanleVel\Data\Catalogs")
         symbcats = ReadINI(myinipath2, "PSCatalogsInstalledINI", "PATH", path_progdata & "\LanleVel\Data\Catalogs")
-        mfgsup = ReadINI(myinipath2, "MfgSupportFiles", "PATH", path_progdata & "\LanleVel\Data\MfgSupportFolders")
+        mfgsup = ReadINI(myinipath2, "MfgSupportFiles", "PATH", path_progdata & "\LanleVel\Data\MfgSupportFiles")
         syms = ReadINI(myinipath2, "LanbenexSymbols", "PATH", path_progdata & "\LanleVel\Data\Symbols")
 
         r22 = ReadINI(myinipath2, "ProgramFiles2018", "PATH", "")
@@ -506,7 +506,7 @@ Public Class frmMain
         Catch ex As Exception
             Return False
         End Try
-        Return True
+        Return False
     End Function
     ''' <summary>
     ''' Returns True as soon as any Allow rule is found in the folder's ACL, whether explicit or
@@ -604,11 +604,11 @@ Public Class frmMain
 
     Dim allfiles As DataTable
     ''' <summary>
-    ''' The scan asks for confirmation every time the tab is selected. RunWorkerAsync throws
-    ''' InvalidOperationException if the previous scan is still running.
+    ''' The scan asks for confirmation every time the tab is selected, unless the previous scan is
+    ''' still running; that scan then goes on and shows its results.
     ''' </summary>
     Private Sub TabControl1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
-        If TabControl1.SelectedTab Is TabPage4 Then
+        If TabControl1.SelectedTab Is TabPage4 AndAlso Not BackgroundWorker1.IsBusy Then
             Dim mfm As Integer = MsgBox("Are you sure you want to run the data permission checker?", vbYesNo + vbQuestion)
             If mfm = vbYes Then
                 ToolStripProgressBar1.Visible = True
@@ -648,9 +648,8 @@ Public Class frmMain
             BackgroundWorker1.ReportProgress((dirs.Length), "Scanning Catalogs...")
         Next
 
-        ' The worker thread resets the bar between phases. This works only because cross-thread
-        ' checks are turned off at load.
-        ToolStripProgressBar1.Value = 0
+        ' The bar is reset between phases on the UI thread, after the progress reported so far.
+        Me.Invoke(Sub() ToolStripProgressBar1.Value = 0)
 
         For Each mfgfile As String In dirs2
             Dim chkwrite As String = CStr(False)
@@ -658,7 +657,7 @@ Public Class frmMain
             allfiles.Rows.Add(mfgfile, chkwrite)
             BackgroundWorker1.ReportProgress((dirs2.Length), "Scanning MFGSupport...")
         Next
-        ToolStripProgressBar1.Value = 0
+        Me.Invoke(Sub() ToolStripProgressBar1.Value = 0)
 
         For Each symfile As String In dirs3
             Dim chkwrite As String = CStr(False)
@@ -666,7 +665,7 @@ Public Class frmMain
             allfiles.Rows.Add(symfile, chkwrite)
             BackgroundWorker1.ReportProgress((dirs3.Length), "Scanning Symbols...")
         Next
-        ToolStripProgressBar1.Value = 0
+        Me.Invoke(Sub() ToolStripProgressBar1.Value = 0)
 
 
     End Sub
@@ -682,6 +681,8 @@ Public Class frmMain
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ToolStripProgressBar1.Visible = False
         ToolStripStatusLabel1.Visible = False
+        ' A folder that can't be read ends the scan; what was scanned before it is still shown.
+        If Not e.Error Is Nothing Then MsgBox(e.Error.ToString)
         DataGridView3.Rows.Clear()
         ' The columns come from the table, so index 0 is Location and index 1 is Writable.
         DataGridView3.DataSource = allfiles

@@ -116,7 +116,9 @@ Public Class FrmMainTests
     Public Sub SoftwareFileChecker_ListsEachFile_FailingRowsMaroon()
         NewRoot()
         Touch(path_pswin4)
-        Using frm = ShowForm()
+        Touch(path_sym_code)
+        ' Another program holds 250.cfg open and lets no one write to it.
+        Using frm = ShowForm(), lock As New IO.FileStream(path_sym_code, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             frm.TabControl1.SelectedTab = frm.TabPage3
             Dim rows = frm.DataGridView2.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).ToList()
             Assert.Equal(31, rows.Count)
@@ -126,6 +128,8 @@ Public Class FrmMainTests
             Dim missing = rows.Single(Function(r) r.Cells(0).Value = path_spec_code)
             Assert.Equal("False", missing.Cells(1).Value)
             Assert.Equal(Drawing.Color.Maroon, missing.DefaultCellStyle.BackColor)
+            Dim held = rows.Single(Function(r) r.Cells(0).Value = path_sym_code)
+            Assert.Equal({"True", "False"}, {held.Cells(1).Value, held.Cells(2).Value})
         End Using
     End Sub
 
@@ -136,17 +140,33 @@ Public Class FrmMainTests
         Touch(path_mfgsup & "\acme.mfg")
         Touch(path_syms & "\acme.dwg")
         Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.Yes)
-            frm.TabControl1.SelectedTab = frm.TabPage4
-            Dim until = Date.Now.AddSeconds(20)
-            While frm.DataGridView3.DataSource Is Nothing AndAlso Date.Now < until
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            End While
+            Scan(frm)
             Dim table As DataTable = frm.DataGridView3.DataSource
             Assert.Equal(3, table.Rows.Count)
             Assert.All(table.Rows.Cast(Of DataRow), Sub(r) Assert.Equal("True", r("Writable")))
             Assert.Equal({"ACME.cat", "acme.mfg", "acme.dwg"}, table.Rows.Cast(Of DataRow).Select(Function(r) IO.Path.GetFileName(r("Location"))))
+            ' A missing folder ends the next scan, and its error is shown after the question.
+            IO.Directory.Delete(path_syms, True)
+            Scan(frm)
+            Assert.Equal(3, answer.Count)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub DataPermissionChecker_TabReselectedDuringAScan_ScanGoesOn()
+        Dim root = NewRoot()
+        IO.Directory.CreateDirectory(path_mfgsup)
+        IO.Directory.CreateDirectory(path_syms)
+        ' Enough catalog files that the scan is still running when the tab is selected again.
+        For i = 1 To 10000
+            Touch(path_cadcat & "\MFG" & i Mod 100 & "\" & i & ".cat")
+        Next
+        Using frm = ShowForm(), answer As New DialogAnswer(DialogResult.Yes)
+            frm.TabControl1.SelectedTab = frm.TabPage4
+            Scan(frm)
+            Assert.Equal(10000, CType(frm.DataGridView3.DataSource, DataTable).Rows.Count)
+        End Using
+        IO.Directory.Delete(root, True)
     End Sub
 
     <Fact>
@@ -154,6 +174,8 @@ Public Class FrmMainTests
         NewRoot()
         Dim r20 = "SOFTWARE\Autodesk\AutoCAD\R20.0\ACAD-E001:409", r22 = "SOFTWARE\Autodesk\AutoCAD\R22.0\ACAD-1001:409"
         Dim profiles = {r20 & "\Profiles\<<Unnamed Profile>>", r20 & "\Profiles\Second", r22 & "\Profiles\<<Unnamed Profile>>"}
+        ' R21 is installed for the machine, but this user has never started it: no Profiles key.
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\Autodesk\AutoCAD\R21.0\ACAD-0001:409").Close()
         For Each profile In profiles
             Registry.LocalMachine.CreateSubKey(profile.Remove(profile.IndexOf("\Profiles"))).Close()
             Using general = Registry.CurrentUser.CreateSubKey(profile & "\General"), variables = Registry.CurrentUser.CreateSubKey(profile & "\Variables")
@@ -167,7 +189,9 @@ Public Class FrmMainTests
             frm.btnAddPaths.PerformClick()
             frm.btnAddPaths.PerformClick()
             frm.btnAddPanel.PerformClick()
+            Assert.Equal(0, cls_ACADPath.Detect())
             Assert.Equal(3, answer.Count)
+            Assert.True(cls_ACADPath.R20 And cls_ACADPath.R22 And Not cls_ACADPath.R21)
         End Using
         ' Read the keys under the names the program opens them by: Mono keeps one handle a name.
         Dim key = Function(name As String) Registry.CurrentUser.OpenSubKey(name.Replace("\", "\\"))

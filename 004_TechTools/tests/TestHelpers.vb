@@ -61,6 +61,17 @@ Friend Module Fixture
         IO.File.WriteAllText(path, "x")
     End Sub
 
+    ''' Leaves the Data Permission Checker tab, selects it again and waits for the scan to end.
+    Sub Scan(ByVal frm As frmMain)
+        frm.TabControl1.SelectedTab = frm.TabPage1
+        frm.TabControl1.SelectedTab = frm.TabPage4
+        Dim until = Date.Now.AddSeconds(20)
+        While frm.BackgroundWorker1.IsBusy AndAlso Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
     ''' Runs a private handler of the form, as its event would.
     Sub Raise(ByVal frm As frmMain, ByVal handler As String, ByVal e As EventArgs)
         GetType(frmMain).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {frm, e})
