@@ -55,9 +55,9 @@ namespace ProjectSpecPrint
 			{
 				// The item line number has two fragments, one in the header OnFormat and one in
 				// the detail OnFormat. Both are removed together when that field is selected.
-				int iidxH = scrD.IndexOf(script_Item_Detail_OnFormat, 0);
+				int idxD = scrD.IndexOf(script_Item_Detail_OnFormat, 0);
 				
-				if (scrH.IndexOf(script_Item_Header_OnFormat, 0) >= 0 || iidxH >= 0)
+				if (scrH.IndexOf(script_Item_Header_OnFormat, 0) >= 0 || idxD >= 0)
 				{
 					foreach (Field f in this._designer.SelectedFields)
 					{
@@ -286,9 +286,9 @@ namespace ProjectSpecPrint
 
 			// The name must equal an installed family name exactly, compared case-sensitively. On
 			// a match the change is applied and the method returns.
-			using (InstalledFontCollection mufont = new InstalledFontCollection())
+			using (InstalledFontCollection installedFonts = new InstalledFontCollection())
 			{
-				foreach (FontFamily ff in mufont.Families)
+				foreach (FontFamily ff in installedFonts.Families)
 				{
 					if (ff.Name == fontName)
 					{

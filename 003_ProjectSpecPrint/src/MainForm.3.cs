@@ -471,7 +471,7 @@ namespace ProjectSpecPrint
         /// This handler serves lstDealerPurchase, which is the only list it leaves selected. Its
         /// MouseMove partner is lstDealerPurchase_MouseMove.
         /// </summary>
-        private void lstDealerPurchasel_MouseDown(object sender, MouseEventArgs e)
+        private void lstDealerPurchase_MouseDown(object sender, MouseEventArgs e)
         {
             _fieldsPointDown = new Point(e.X, e.Y);
             _fieldsIndexDown = (sender as ListBox).SelectedIndex;

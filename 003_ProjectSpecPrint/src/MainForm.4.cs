@@ -71,7 +71,7 @@ namespace ProjectSpecPrint
 
         }
 
-        private void lstAddtionalCharge_MouseDown(object sender, MouseEventArgs e)
+        private void lstAdditionalCharge_MouseDown(object sender, MouseEventArgs e)
         {
             _fieldsPointDown = new Point(e.X, e.Y);
             _fieldsIndexDown = ((ListBox)sender).SelectedIndex;
@@ -100,7 +100,7 @@ namespace ProjectSpecPrint
             this.lstDetailMiscellaneous.SelectedIndex = -1;
         }
 
-        private void lstAddtionalCharge_MouseMove(object sender, MouseEventArgs e)
+        private void lstAdditionalCharge_MouseMove(object sender, MouseEventArgs e)
         {
             if ((Control.MouseButtons & MouseButtons.Left) != 0)
             {
@@ -519,13 +519,13 @@ namespace ProjectSpecPrint
                 if (newField.Calculated)
                 {
                     if (newField.Text == _designer.Report.Fields[i].Text && i != _designer.Report.Fields.Count - 1 && newField.Section == _designer.Report.Fields[i].Section)
-                        DeleteDublicateField(newField.Text + " has already in " + newField.Section.ToString() + " section.");
+                        DeleteDuplicateField(newField.Text + " has already in " + newField.Section.ToString() + " section.");
                 }
                 else if (newField.Name == _designer.Report.Fields[i].Name && i != _designer.Report.Fields.Count - 1 && newField.Section == _designer.Report.Fields[i].Section)
-                    DeleteDublicateField(newField.Name + " has already in " + newField.Section.ToString() + " section.");
+                    DeleteDuplicateField(newField.Name + " has already in " + newField.Section.ToString() + " section.");
         }
 
-        private void DeleteDublicateField(string msg)
+        private void DeleteDuplicateField(string msg)
         {
             {
                 // Any answer other than Yes deletes the current selection, which is the new field.
@@ -742,7 +742,7 @@ namespace ProjectSpecPrint
             // the last field in the collection.
             for (int i = 0; i < _designer.Report.Fields.Count; i++)
                 if (bSelect && fld.Text == _designer.Report.Fields[i].Text && i != _designer.Report.Fields.Count - 1 && fld.Section == _designer.Report.Fields[i].Section)
-                    DeleteDublicateField(fld.Text + " has already in " + fld.Section.ToString() + " section.");
+                    DeleteDuplicateField(fld.Text + " has already in " + fld.Section.ToString() + " section.");
         }
         #endregion
     }

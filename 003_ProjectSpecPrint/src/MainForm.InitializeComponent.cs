@@ -86,7 +86,7 @@ namespace ProjectSpecPrint
         string _Complete = "CompletePicture";
         string _BoundPictureField = "BoundPictureField";
         string script_Image, script_Complete, script_Item_Header_OnFormat, script_Item_Detail_OnFormat;
-        bool SelectTemmplatePrint, SelectTemmplatePreview, endTheProgram;
+        bool SelectTemplatePrint, SelectTemplatePreview, endTheProgram;
         bool _borland, _noFile, _dirty, _new, _saveRecentReport, _closeRequestedWhileRendering, _timerUpdateNeeded, _isPreviewRendering;
         bool do2Columns, _DragDetailField, _useFieldWrappers = true, _dragSource;
         internal bool _autoSave;
@@ -291,13 +291,13 @@ namespace ProjectSpecPrint
                 FieldList(out lstShippingInfo, "Shipping Information", lstShippingInfo_MouseDown, lstShippingInfo_MouseMove),
                 FieldList(out lstDates, "Dates", lstDates_MouseDown, lstDates_MouseMove),
                 FieldList(out lstPurchaseInfo, "Purchase Information", lstPurchaseInfo_MouseDown, lstPurchaseInfo_MouseMove),
-                FieldList(out lstAdditionalCharge, "Additional Charges", lstAddtionalCharge_MouseDown, lstAddtionalCharge_MouseMove)));
+                FieldList(out lstAdditionalCharge, "Additional Charges", lstAdditionalCharge_MouseDown, lstAdditionalCharge_MouseMove)));
             dtpPrice = NewPage("dtpPrice", "Price", FieldLists(
                 FieldList(out lstPriceList, "List Price", lstPrice_MouseDown, lstPrice_MouseMove),
                 FieldList(out lstZone, "Zone", lstZone_MouseDown, lstZone_MouseMove),
                 FieldList(out lstMargin, "Margin", lstMargin_MouseDown, lstMargin_MouseMove),
                 FieldList(out lstCustomerSell, "Customer Sell", lstCustomerSell_MouseDown, lstCustomerSell_MouseMove),
-                FieldList(out lstDealerPurchase, "Dealer Purchase", lstDealerPurchasel_MouseDown, lstDealerPurchase_MouseMove)));
+                FieldList(out lstDealerPurchase, "Dealer Purchase", lstDealerPurchase_MouseDown, lstDealerPurchase_MouseMove)));
             dtpTotal = NewPage("dtpTotal", "Total", FieldLists(
                 FieldList(out lstTotalPrice, "Total Price", lstTotalPrice_MouseDown, lstTotalPrice_MouseMove),
                 FieldList(out lstTotalPercentage, "Total Percentage", lstTotalPercentage_MouseDown, lstTotalPercentage_MouseMove),

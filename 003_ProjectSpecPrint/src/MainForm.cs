@@ -68,8 +68,8 @@ namespace ProjectSpecPrint
         _sifPath = sifFile;
         _template = selecttemplate;
         _recentReport = selectReport;
-        SelectTemmplatePrint = SelectPrintBtn;
-        SelectTemmplatePreview = SelectPreviewBtn;
+        SelectTemplatePrint = SelectPrintBtn;
+        SelectTemplatePreview = SelectPreviewBtn;
 
         // ## Start App with 80% of the Window size
         Screen _screen = Screen.FromPoint(Point.Empty);
@@ -151,7 +151,7 @@ namespace ProjectSpecPrint
         /// </summary>
         private void MainForm_Load(object sender, System.EventArgs e)
     {
-        if (AppUtils.PrintFunction == "1" && SelectTemmplatePrint)
+        if (AppUtils.PrintFunction == "1" && SelectTemplatePrint)
         {
             Visible = false;
         }
@@ -270,11 +270,11 @@ namespace ProjectSpecPrint
             else if (AppUtils.PrintFunction == "2")
             {
                 ReloadSelectedFile((string)_recentFiles[recnt], true);
-                if (SelectTemmplatePreview)
+                if (SelectTemplatePreview)
                 {
                     DoPreview();
                 }
-                else if (SelectTemmplatePrint)
+                else if (SelectTemplatePrint)
                 {
                     DoPreview();
                     DoPreviewPrint();
@@ -286,11 +286,11 @@ namespace ProjectSpecPrint
                 if (_recentFiles.Count > 0)
                 {
                     ReloadSelectedFile((string)_recentFiles[recnt], true);
-                    if (SelectTemmplatePreview)
+                    if (SelectTemplatePreview)
                     {
                         DoPreview();
                     }
-                    else if (SelectTemmplatePrint)
+                    else if (SelectTemplatePrint)
                     {
                         DoPreview();
                         DoPreviewPrint();
@@ -579,8 +579,8 @@ namespace ProjectSpecPrint
         _sifPath = "";
         _template = "";
         _recentReport = "";
-        SelectTemmplatePrint = false;
-        SelectTemmplatePreview = false;
+        SelectTemplatePrint = false;
+        SelectTemplatePreview = false;
         _appConfig.SaveAppState();
         components.Dispose();
         Dispose();
@@ -660,9 +660,9 @@ namespace ProjectSpecPrint
 
     #region ** files
 
-    string GetSifMasterble(string connString)
+    string GetSifMasterTable(string connString)
     {
-        string sifMaterTable = null;
+        string sifMasterTable = null;
         OleDbConnection conn = new OleDbConnection(connString);
         try
         {
@@ -673,8 +673,8 @@ namespace ProjectSpecPrint
                 string type = r["TABLE_TYPE"].ToString().ToUpper();
                 if (type != "TABLE" && type != "VIEW" && type != "LINK")
                     continue;
-                sifMaterTable = r["TABLE_NAME"].ToString();
-                if (sifMaterTable == "SifMaster")
+                sifMasterTable = r["TABLE_NAME"].ToString();
+                if (sifMasterTable == "SifMaster")
                     break;
             }
         }
@@ -685,7 +685,7 @@ namespace ProjectSpecPrint
         {
             conn.Close();
         }
-        return sifMaterTable;
+        return sifMasterTable;
     }
 
     private string DataConnect()

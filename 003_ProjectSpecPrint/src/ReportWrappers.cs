@@ -19,7 +19,7 @@ namespace ProjectSpecPrint
         /// </summary>
         protected C1Report _report;
 
-        private ReportMargion _mrg;
+        private ReportMargin _mrg;
         private ReportBackgroundPicture _rptPic;
 
         /// <summary>
@@ -174,7 +174,7 @@ namespace ProjectSpecPrint
         /// </summary>
         [Category("Layout")]
         [TypeConverter(typeof(ExpandableObjectConverter))]
-        public ReportMargion Margion
+        public ReportMargin Margion
         {
             get
             {
@@ -182,7 +182,7 @@ namespace ProjectSpecPrint
                 // cached object always reflects the report's current layout.
                 if (_mrg == null)
                 {
-                    _mrg = new ReportMargion(this._report);
+                    _mrg = new ReportMargin(this._report);
                 }
                 return _mrg;
             }

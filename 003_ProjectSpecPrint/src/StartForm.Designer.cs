@@ -15,10 +15,10 @@ namespace ProjectSpecPrint {
         private C1.Win.C1Sizer.C1Sizer	c1Sizer2;
         private System.Windows.Forms.Panel pnlDefaultReports;
         private System.Windows.Forms.Label label2;
-        private System.Windows.Forms.Panel pnlDefaultTempletes;
+        private System.Windows.Forms.Panel pnlDefaultTemplates;
         private System.Windows.Forms.Label label1;
 
-        private System.Windows.Forms.ListView lstRecentTemplete;
+        private System.Windows.Forms.ListView lstRecentTemplate;
         private ColumnHeader columnHeader1;
         private ColumnHeader columnHeader2;
         private C1.Win.C1Sizer.C1Sizer c1Sizer1;
@@ -73,7 +73,7 @@ namespace ProjectSpecPrint {
             this.pnlDefaultReports = new System.Windows.Forms.Panel();
             this.label2 = new System.Windows.Forms.Label();
             this.defaultReports = new System.Windows.Forms.ListBox();
-            this.pnlDefaultTempletes = new System.Windows.Forms.Panel();
+            this.pnlDefaultTemplates = new System.Windows.Forms.Panel();
             this.label1 = new System.Windows.Forms.Label();
             this.DefaultTemplates = new System.Windows.Forms.ListBox();
             this.Browse = new System.Windows.Forms.TabPage();
@@ -86,7 +86,7 @@ namespace ProjectSpecPrint {
             this.lstUserTemplate = new System.Windows.Forms.ListView();
             this.columnHeader6 = new System.Windows.Forms.ColumnHeader();
             this.Recent = new System.Windows.Forms.TabPage();
-            this.lstRecentTemplete = new System.Windows.Forms.ListView();
+            this.lstRecentTemplate = new System.Windows.Forms.ListView();
             this.columnHeader1 = new System.Windows.Forms.ColumnHeader();
             this.columnHeader2 = new System.Windows.Forms.ColumnHeader();
             this.contextMenuStrip_UserTemplate = new System.Windows.Forms.ContextMenuStrip(this.components);
@@ -116,7 +116,7 @@ namespace ProjectSpecPrint {
             ((System.ComponentModel.ISupportInitialize)(this.c1Sizer2)).BeginInit();
             this.c1Sizer2.SuspendLayout();
             this.pnlDefaultReports.SuspendLayout();
-            this.pnlDefaultTempletes.SuspendLayout();
+            this.pnlDefaultTemplates.SuspendLayout();
             this.Browse.SuspendLayout();
             ((System.ComponentModel.ISupportInitialize)(this.c1Sizer1)).BeginInit();
             this.c1Sizer1.SuspendLayout();
@@ -165,7 +165,7 @@ namespace ProjectSpecPrint {
             this.c1Sizer2.Border.Corners = new C1.Win.C1Sizer.Corners(3, 3, 3, 3);
             this.c1Sizer2.Border.Thickness = new System.Windows.Forms.Padding(1);
             this.c1Sizer2.Controls.Add(this.pnlDefaultReports);
-            this.c1Sizer2.Controls.Add(this.pnlDefaultTempletes);
+            this.c1Sizer2.Controls.Add(this.pnlDefaultTemplates);
             this.c1Sizer2.Dock = System.Windows.Forms.DockStyle.Fill;
             // 
             // 
@@ -215,14 +215,14 @@ namespace ProjectSpecPrint {
             this.defaultReports.SelectedIndexChanged += new System.EventHandler(this.defaultReports_SelectedIndexChanged);
             this.defaultReports.MouseDown += new System.Windows.Forms.MouseEventHandler(this.defaultReports_MouseDown);
             // 
-            // pnlDefaultTempletes
+            // pnlDefaultTemplates
             // 
-            this.pnlDefaultTempletes.Controls.Add(this.label1);
-            this.pnlDefaultTempletes.Controls.Add(this.DefaultTemplates);
-            this.pnlDefaultTempletes.Location = new System.Drawing.Point(5, 5);
-            this.pnlDefaultTempletes.Name = "pnlDefaultTempletes";
-            this.pnlDefaultTempletes.Size = new System.Drawing.Size(174, 217);
-            this.pnlDefaultTempletes.TabIndex = 2;
+            this.pnlDefaultTemplates.Controls.Add(this.label1);
+            this.pnlDefaultTemplates.Controls.Add(this.DefaultTemplates);
+            this.pnlDefaultTemplates.Location = new System.Drawing.Point(5, 5);
+            this.pnlDefaultTemplates.Name = "pnlDefaultTemplates";
+            this.pnlDefaultTemplates.Size = new System.Drawing.Size(174, 217);
+            this.pnlDefaultTemplates.TabIndex = 2;
             // 
             // label1
             // 
@@ -360,7 +360,7 @@ namespace ProjectSpecPrint {
             // Recent
             // 
             this.Recent.BackColor = System.Drawing.SystemColors.Control;
-            this.Recent.Controls.Add(this.lstRecentTemplete);
+            this.Recent.Controls.Add(this.lstRecentTemplate);
             this.Recent.Location = new System.Drawing.Point(4, 22);
             this.Recent.Name = "Recent";
             this.Recent.Padding = new System.Windows.Forms.Padding(3);
@@ -368,26 +368,26 @@ namespace ProjectSpecPrint {
             this.Recent.TabIndex = 2;
             this.Recent.Text = "Recent Report";
             // 
-            // lstRecentTemplete
+            // lstRecentTemplate
             // 
-            this.lstRecentTemplete.Columns.AddRange(new System.Windows.Forms.ColumnHeader[] {
+            this.lstRecentTemplate.Columns.AddRange(new System.Windows.Forms.ColumnHeader[] {
             this.columnHeader1,
             this.columnHeader2});
-            this.lstRecentTemplete.Dock = System.Windows.Forms.DockStyle.Fill;
-            this.lstRecentTemplete.FullRowSelect = true;
-            this.lstRecentTemplete.GridLines = true;
-            this.lstRecentTemplete.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable;
-            this.lstRecentTemplete.HideSelection = false;
-            this.lstRecentTemplete.Location = new System.Drawing.Point(3, 3);
-            this.lstRecentTemplete.MultiSelect = false;
-            this.lstRecentTemplete.Name = "lstRecentTemplete";
-            this.lstRecentTemplete.Size = new System.Drawing.Size(609, 227);
-            this.lstRecentTemplete.Sorting = System.Windows.Forms.SortOrder.Ascending;
-            this.lstRecentTemplete.TabIndex = 0;
-            this.lstRecentTemplete.UseCompatibleStateImageBehavior = false;
-            this.lstRecentTemplete.View = System.Windows.Forms.View.Details;
-            this.lstRecentTemplete.SelectedIndexChanged += new System.EventHandler(this.lstRecentTemplete_SelectedIndexChanged);
-            this.lstRecentTemplete.MouseHover += new System.EventHandler(this.lstRecentTemplete_MouseHover);
+            this.lstRecentTemplate.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.lstRecentTemplate.FullRowSelect = true;
+            this.lstRecentTemplate.GridLines = true;
+            this.lstRecentTemplate.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable;
+            this.lstRecentTemplate.HideSelection = false;
+            this.lstRecentTemplate.Location = new System.Drawing.Point(3, 3);
+            this.lstRecentTemplate.MultiSelect = false;
+            this.lstRecentTemplate.Name = "lstRecentTemplate";
+            this.lstRecentTemplate.Size = new System.Drawing.Size(609, 227);
+            this.lstRecentTemplate.Sorting = System.Windows.Forms.SortOrder.Ascending;
+            this.lstRecentTemplate.TabIndex = 0;
+            this.lstRecentTemplate.UseCompatibleStateImageBehavior = false;
+            this.lstRecentTemplate.View = System.Windows.Forms.View.Details;
+            this.lstRecentTemplate.SelectedIndexChanged += new System.EventHandler(this.lstRecentTemplate_SelectedIndexChanged);
+            this.lstRecentTemplate.MouseHover += new System.EventHandler(this.lstRecentTemplate_MouseHover);
             // 
             // columnHeader1
             // 
@@ -614,7 +614,7 @@ namespace ProjectSpecPrint {
             ((System.ComponentModel.ISupportInitialize)(this.c1Sizer2)).EndInit();
             this.c1Sizer2.ResumeLayout(false);
             this.pnlDefaultReports.ResumeLayout(false);
-            this.pnlDefaultTempletes.ResumeLayout(false);
+            this.pnlDefaultTemplates.ResumeLayout(false);
             this.Browse.ResumeLayout(false);
             ((System.ComponentModel.ISupportInitialize)(this.c1Sizer1)).EndInit();
             this.c1Sizer1.ResumeLayout(false);

@@ -50,7 +50,7 @@ namespace ProjectSpecPrint
         }
 
         //Load all the .xml files into Default Template Tab
-        private void LoadDefaultTempletes()
+        private void LoadDefaultTemplates()
         {
             //Get all the files
             DefaultTemplates.Items.Clear();
@@ -221,7 +221,7 @@ namespace ProjectSpecPrint
                 {
                     //load the report and add it to the template list.
                     rpt.Load(doc, reports[i]);
-                    lstRecentTemplete.Items.Add(
+                    lstRecentTemplate.Items.Add(
                         new ListViewItem(new string[] {new ReportItem(rpt).ToString(),fp}, group));
                 }
                 catch (Exception ex)
@@ -237,19 +237,19 @@ namespace ProjectSpecPrint
         private void StartForm_Load(object sender, EventArgs e)
         {
             //Load Default Templates
-            LoadDefaultTempletes();
+            LoadDefaultTemplates();
 
             //Load Recent Reports
             InitRecentReport();
 
             //Load User Templates
-            loadUserTempates();
+            loadUserTemplates();
 
             // SaveAsDefault stays off until the User Template tab is chosen.
             SaveAsDefault.Enabled = false;
         }
 
-        private void loadUserTempates()
+        private void loadUserTemplates()
         {
             string[] userTemplateSource = null;
 
@@ -416,12 +416,12 @@ namespace ProjectSpecPrint
         }
 
         //When Recent Report Tab Index Changed Set the Data
-        private void lstRecentTemplete_SelectedIndexChanged(object sender, EventArgs e)
+        private void lstRecentTemplate_SelectedIndexChanged(object sender, EventArgs e)
         {
-            ListView.SelectedIndexCollection items = lstRecentTemplete.SelectedIndices;
+            ListView.SelectedIndexCollection items = lstRecentTemplate.SelectedIndices;
             if (items.Count >= 1)
             {
-                ListViewItem itemToBeSelect = lstRecentTemplete.Items[items[0]] as ListViewItem;
+                ListViewItem itemToBeSelect = lstRecentTemplate.Items[items[0]] as ListViewItem;
                 selectedFile = itemToBeSelect.SubItems[1].Text;
                 selectedSubReport = itemToBeSelect.SubItems[0].Text;
             }
@@ -490,7 +490,7 @@ namespace ProjectSpecPrint
                
                 if (_recentReports != null)
                 {
-                    lstRecentTemplete.Items.Clear();
+                    lstRecentTemplate.Items.Clear();
                     for (int i = 0; i < _recentReports.Count; i++)
                     {                                               
                         string strSource;
@@ -507,7 +507,7 @@ namespace ProjectSpecPrint
                         // the stored list.
                         if (File.Exists(temp))
                         {
-                            lstRecentTemplete.Items.Add(
+                            lstRecentTemplate.Items.Add(
                             new ListViewItem(new string[] { strSource, temp })
                             );
                         }
@@ -522,7 +522,7 @@ namespace ProjectSpecPrint
                 //Load Default Reports                
                 if (SavedDefault)
                 {
-                    LoadDefaultTempletes();
+                    LoadDefaultTemplates();
                 }
                 SavedDefault = false;
                 msg.Text = "Default template(s)...";
@@ -858,15 +858,15 @@ namespace ProjectSpecPrint
         }
 
         //Add some tool tip to the recent report tab
-        private void lstRecentTemplete_MouseHover(object sender, EventArgs e)
+        private void lstRecentTemplate_MouseHover(object sender, EventArgs e)
         {
-            lstRecentTemplete.ShowItemToolTips = true;
-            ListView.SelectedIndexCollection items = lstRecentTemplete.SelectedIndices;
+            lstRecentTemplate.ShowItemToolTips = true;
+            ListView.SelectedIndexCollection items = lstRecentTemplate.SelectedIndices;
 
             if (items.Count >= 1)
             {
-                ListViewItem itemToBeSelect = lstRecentTemplete.Items[items[0]] as ListViewItem;
-                lstRecentTemplete.Items[0].ToolTipText = itemToBeSelect.SubItems[1].Text;
+                ListViewItem itemToBeSelect = lstRecentTemplate.Items[items[0]] as ListViewItem;
+                lstRecentTemplate.Items[0].ToolTipText = itemToBeSelect.SubItems[1].Text;
               
             }
         }

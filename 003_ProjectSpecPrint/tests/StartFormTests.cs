@@ -355,7 +355,7 @@ namespace ProjectSpecPrint.Tests
             AppSettings.SaveList(AppGlobal.recentReports, new ArrayList { Recent("Price Report"), gone + "*Gone", Recent("Line Item Listing") }, false);
             Run(Tab(2), On<StartForm>("choose", f =>
                 {
-                    ListView recent = Get<ListView>(f, "lstRecentTemplete");
+                    ListView recent = Get<ListView>(f, "lstRecentTemplate");
                     Assert.Equal(new[] { "Line Item Listing", "Price Report" }, recent.Items.Cast<ListViewItem>().Select(i => i.Text));
                     recent.Items[0].Selected = true;
                 }),

@@ -7,14 +7,14 @@ namespace ProjectSpecPrint
     /// <summary>
     /// Expandable grid node for the page margins; every value lives in the report layout, in twips.
     /// </summary>
-    public class ReportMargion
+    public class ReportMargin
     {
         private C1Report _report;
         /// <summary>
-        /// ReportMargion Constructor
+        /// ReportMargin Constructor
         /// </summary>
         /// <param name="report"></param>
-        public ReportMargion(C1Report report)
+        public ReportMargin(C1Report report)
         {
             this._report = report;
         }
