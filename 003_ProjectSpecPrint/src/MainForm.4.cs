@@ -384,7 +384,7 @@ namespace ProjectSpecPrint
             }
             else if (btnField == this.rbtnFieldCommonCalculated)
             {
-                CommonFields.SetupField(_designer.Report, ref newField, (String)_createInfo, script_Item_Header_OnFormat, script_Item_Detail_OnFormat);
+                CommonFields.SetupField(_designer.Report, ref newField, _createInfo, script_Item_Header_OnFormat, script_Item_Detail_OnFormat);
                 // The item line number field is accepted only in the Detail section.
                 if (newField.Name == AppGlobal.ItemLineNumber && e.Section != rootSection)
                     err = true;

@@ -132,16 +132,13 @@ namespace ProjectSpecPrint
     {
         Cursor = Cursors.WaitCursor;
         clsMain cmain = new clsMain();
-        bool a = cmain.CreateSifDatabase(AppUtils.IniFilePath, _sifPath);
-
-        if (!a)
+        if (!cmain.CreateSifDatabase(AppUtils.IniFilePath, _sifPath))
         {
             AppUtils.MsgBox("Creating SIF database failed. SpecPrint will be closed.", "SIF Database Error");
             Cursor = Cursors.Default;
             return false;
         }
-        clsFile _cFile = new clsFile();
-        AppDataSource.sifDataSource = _cFile.MDBPath();
+        AppDataSource.sifDataSource = new clsFile().MDBPath();
         return true;
     }
     #endregion
@@ -628,10 +625,10 @@ namespace ProjectSpecPrint
         return false;
     }
 
-    void UpdateFormCaption(bool _ds)
+    void UpdateFormCaption(bool designMode)
     {
         string ms;
-        if (_ds)
+        if (designMode)
         {
             ms = "Edit Template: ";
         }
@@ -705,9 +702,7 @@ namespace ProjectSpecPrint
             return;
         
         newrep.DataSource.ConnectionString = _ds;
-        string SelectedTable = null;
-        SelectedTable = AppDataSource.RecordSource();
-        newrep.DataSource.RecordSource = SelectedTable;
+        newrep.DataSource.RecordSource = AppDataSource.RecordSource();
         
         Section hd;
         hd = newrep.Sections[SectionTypeEnum.Header];
@@ -716,13 +711,13 @@ namespace ProjectSpecPrint
 
         var fldCnt = newrep.DataSource.GetDBFieldList(true).Length;
         
-        Section det = newrep.Sections[SectionTypeEnum.PageHeader];
+        Section ph = newrep.Sections[SectionTypeEnum.PageHeader];
+        ph.Visible = true;
+        ph.Height = 5 * 100;
+        Section det;
+        det = newrep.Sections[SectionTypeEnum.Detail];
         det.Visible = true;
-        det.Height = 5 * 100;
-        Section ft;
-        ft = newrep.Sections[SectionTypeEnum.Detail];
-        ft.Visible = true;
-        ft.Height = 12 * 100;
+        det.Height = 12 * 100;
         if (do2Columns)
         {
             newrep.Layout.ColumnLayout = ColumnLayoutEnum.Across;
@@ -733,14 +728,14 @@ namespace ProjectSpecPrint
             newrep.Layout.ColumnLayout = ColumnLayoutEnum.Down;
             newrep.Layout.Columns = 1;
         }
-        Section ph;
-        ph = newrep.Sections[SectionTypeEnum.PageFooter];
-        ph.Visible = true;
-        ph.Height = 6 * 100;
         Section pf;
-        pf = newrep.Sections[SectionTypeEnum.Footer];
+        pf = newrep.Sections[SectionTypeEnum.PageFooter];
         pf.Visible = true;
         pf.Height = 6 * 100;
+        Section ft;
+        ft = newrep.Sections[SectionTypeEnum.Footer];
+        ft.Visible = true;
+        ft.Height = 6 * 100;
 
         _reportList.Items.Add(new ReportItem(newrep));
 

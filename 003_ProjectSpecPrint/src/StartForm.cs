@@ -45,7 +45,6 @@ namespace ProjectSpecPrint
         {
             InitializeComponent();
             _sifPath = sifPath;          
-            clsSpecialFolders sFolders = new clsSpecialFolders();
             DefaultTemplatePath = AppUtils.defaultTemplatePath;
         }
 
@@ -421,7 +420,7 @@ namespace ProjectSpecPrint
             ListView.SelectedIndexCollection items = lstRecentTemplate.SelectedIndices;
             if (items.Count >= 1)
             {
-                ListViewItem itemToBeSelect = lstRecentTemplate.Items[items[0]] as ListViewItem;
+                ListViewItem itemToBeSelect = lstRecentTemplate.Items[items[0]];
                 selectedFile = itemToBeSelect.SubItems[1].Text;
                 selectedSubReport = itemToBeSelect.SubItems[0].Text;
             }
@@ -686,7 +685,7 @@ namespace ProjectSpecPrint
             {
                 this.Cursor = Cursors.WaitCursor;
                
-                ListViewItem itemToBeSelect = lstUserTemplate.Items[items[0]] as ListViewItem;
+                ListViewItem itemToBeSelect = lstUserTemplate.Items[items[0]];
 
                 selectedFile = itemToBeSelect.SubItems[0].Text; 
                 
@@ -768,7 +767,7 @@ namespace ProjectSpecPrint
 
             if (items.Count >= 1)
             {
-                ListViewItem itemToBeSelect = lstUserReport.Items[items[0]] as ListViewItem;
+                ListViewItem itemToBeSelect = lstUserReport.Items[items[0]];
                 selectedFile = itemToBeSelect.SubItems[1].Text;
                 selectedSubReport = itemToBeSelect.SubItems[0].Text;
             }
@@ -849,7 +848,7 @@ namespace ProjectSpecPrint
             ListView.SelectedIndexCollection items = lstUserReport.SelectedIndices;
             if (items.Count >= 1)
             {
-                ListViewItem itemToBeSelect = lstUserReport.Items[items[0]] as ListViewItem;
+                ListViewItem itemToBeSelect = lstUserReport.Items[items[0]];
                 // The tooltip, showing the source path of the selected row, is placed on item 0.
                 lstUserReport.Items[0].ToolTipText = itemToBeSelect.SubItems[1].Text;
                
@@ -865,7 +864,7 @@ namespace ProjectSpecPrint
 
             if (items.Count >= 1)
             {
-                ListViewItem itemToBeSelect = lstRecentTemplate.Items[items[0]] as ListViewItem;
+                ListViewItem itemToBeSelect = lstRecentTemplate.Items[items[0]];
                 lstRecentTemplate.Items[0].ToolTipText = itemToBeSelect.SubItems[1].Text;
               
             }
