@@ -16,7 +16,7 @@ namespace ProjectSpecPrint.Tests
         static readonly string ExampleSif = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Example.sif");
 
         /// <summary>
-        /// Every name the program's field lists know (MainForm.Designer.cs UpdateFields, MainForm.4.cs).
+        /// Every name the program's field lists know (MainForm.Implementation.cs UpdateFields, MainForm.DesignerEvents.cs).
         /// </summary>
         const string FieldListNames =
             "Expanded_Description Extended_Description Taxable Table_of_Contents Part_Classification Model_Description KeyNumber " +
