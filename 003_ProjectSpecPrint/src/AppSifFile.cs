@@ -9,20 +9,20 @@ namespace ProjectSpecPrint
     /// </summary>
     public static class AppSifFile
     {
-        private static string _sifNM;
+        private static string _sifFileName;
         private static string _sifFilePath ;
-        private static string m_SIFName_Tmp;
+        private static string _tempPrintSif;
         
 
         public static string sifFileName
         {
             get
             {
-                return _sifNM;
+                return _sifFileName;
             }
             set
             {
-                _sifNM = value;
+                _sifFileName = value;
             }
         }
 
@@ -45,11 +45,11 @@ namespace ProjectSpecPrint
         {
             get
             {
-                return m_SIFName_Tmp;
+                return _tempPrintSif;
             }
             set
             {
-                m_SIFName_Tmp = value;
+                _tempPrintSif = value;
             }
         }
     }

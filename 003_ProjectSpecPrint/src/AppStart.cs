@@ -21,8 +21,8 @@ namespace ProjectSpecPrint
 
         public static void StartReportDesigner(string _sifPath)
         {
-            string _REPpath = null;
-            string _reportPath = null;
+            string _templatePath = null;
+            string _reportName = null;
 
             ArrayList recentFiles = AppSettings.LoadList(AppGlobal.recentFiles);
             if(recentFiles!=null)
@@ -45,11 +45,11 @@ namespace ProjectSpecPrint
             {
                 if (recentReports.Count > 0)
                 {
-                    _REPpath = (string)recentReports[0];
-                    int pos = _REPpath.IndexOf("*");
-                    _reportPath = _REPpath.Substring(pos+1);
-                    _REPpath = _REPpath.Substring(0, pos);
-                    MainForm dlg = new MainForm(_sifPath, _REPpath, _reportPath, false, false);
+                    _templatePath = (string)recentReports[0];
+                    int pos = _templatePath.IndexOf("*");
+                    _reportName = _templatePath.Substring(pos+1);
+                    _templatePath = _templatePath.Substring(0, pos);
+                    MainForm dlg = new MainForm(_sifPath, _templatePath, _reportName, false, false);
                     dlg.ShowDialog();
                 }
                 else // open the first recent file
@@ -77,8 +77,8 @@ namespace ProjectSpecPrint
 
         public static void StartPrintPreview(string _sifPath)
         {
-            string _REPpath = null;
-            string _reportPath = null;
+            string _templatePath = null;
+            string _reportName = null;
 
             ArrayList recentReports = AppSettings.LoadList(AppGlobal.recentReports);
             ArrayList cleanList = AppSettings.removeBadReports(recentReports);
@@ -88,11 +88,11 @@ namespace ProjectSpecPrint
             }
             if (recentReports.Count > 0)
             {
-                _REPpath = (string)recentReports[0];
-                int pos = _REPpath.IndexOf("*");
-                _reportPath = _REPpath.Substring(pos + 1);
-                _REPpath = _REPpath.Substring(0, pos);
-                MainForm dlg = new MainForm(_sifPath, _REPpath, _reportPath, true, false);
+                _templatePath = (string)recentReports[0];
+                int pos = _templatePath.IndexOf("*");
+                _reportName = _templatePath.Substring(pos + 1);
+                _templatePath = _templatePath.Substring(0, pos);
+                MainForm dlg = new MainForm(_sifPath, _templatePath, _reportName, true, false);
                 dlg.ShowDialog();
 
                 if (File.Exists(AppDataSource.sifDataSource))
