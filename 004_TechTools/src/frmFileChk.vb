@@ -29,9 +29,7 @@ Public Class frmFileChk
 			Try
 				Dim myperm As New CheckPerm
 				myperm.UserName = Environment.UserDomainName & "\" & Environment.UserName
-				' 1179926 is 0x120116, the sum FILE_GENERIC_WRITE gives in the enum below (0x20000
-				' + 2 + 256 + 16 + 4 + 0x100000), so the check asks for generic write access.
-				myperm.AccessMask = 1179926
+				myperm.AccessMask = FileAccessType.FILE_GENERIC_WRITE
 				myperm.Path = item
 				If myperm.HasAccess Then
 					chkpermissions = True
