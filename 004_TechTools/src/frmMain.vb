@@ -638,9 +638,7 @@ Public Class frmMain
         For Each catdir As String In dirs
             Dim files = IO.Directory.GetFiles(catdir)
             For Each catfile As String In files
-                Dim chkwrite As String = CStr(False)
-                chkwrite = CStr(chkfilewrite(catfile))
-                allfiles.Rows.Add(catfile, chkwrite)
+                allfiles.Rows.Add(catfile, CStr(chkfilewrite(catfile)))
             Next
             ' The first ReportProgress argument carries the item count, not a percentage.
             ' ProgressChanged uses it as the bar Maximum and steps once per call. For example, 40
@@ -652,17 +650,13 @@ Public Class frmMain
         Me.Invoke(Sub() ToolStripProgressBar1.Value = 0)
 
         For Each mfgfile As String In dirs2
-            Dim chkwrite As String = CStr(False)
-            chkwrite = CStr(chkfilewrite(mfgfile))
-            allfiles.Rows.Add(mfgfile, chkwrite)
+            allfiles.Rows.Add(mfgfile, CStr(chkfilewrite(mfgfile)))
             BackgroundWorker1.ReportProgress((dirs2.Length), "Scanning MFGSupport...")
         Next
         Me.Invoke(Sub() ToolStripProgressBar1.Value = 0)
 
         For Each symfile As String In dirs3
-            Dim chkwrite As String = CStr(False)
-            chkwrite = CStr(chkfilewrite(symfile))
-            allfiles.Rows.Add(symfile, chkwrite)
+            allfiles.Rows.Add(symfile, CStr(chkfilewrite(symfile)))
             BackgroundWorker1.ReportProgress((dirs3.Length), "Scanning Symbols...")
         Next
         Me.Invoke(Sub() ToolStripProgressBar1.Value = 0)
@@ -1072,7 +1066,7 @@ Public Class frmMain
                     ' missing numbered key reads as "0", and that value then becomes a section
                     ' name.
                     For catQty = 1 To updcatnum
-                        Dim updateEntry As String = CStr(ReadINI(myfile, intmfgname & " UPDATE CATALOGS", catQty, "0"))
+                        Dim updateEntry As String = ReadINI(myfile, intmfgname & " UPDATE CATALOGS", catQty, "0")
 
                         WritePrivateProfileString(mfgname & myEndNum, catQty, (updateEntry & myEndNum), inipath)
                         WritePrivateProfileString(updateEntry & myEndNum, "MFG", (mfgname & myEndNum), inipath)
