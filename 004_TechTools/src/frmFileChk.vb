@@ -79,10 +79,9 @@ Public Class frmFileChk
 	End Function
 
 	''' <summary>
-	''' Despite its name this handles CellDoubleClick; with full-row selection the clicked row is
-	''' SelectedRows(0).
+	''' With full-row selection the double-clicked row is SelectedRows(0).
 	''' </summary>
-	Private Sub DataGridView1_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellDoubleClick
+	Private Sub DataGridView1_CellDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellDoubleClick
 		Try
 			Dim mylocation As String = DataGridView1.SelectedRows(0).Cells(0).Value
 			Process.Start(mylocation)

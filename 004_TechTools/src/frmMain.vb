@@ -124,7 +124,7 @@ Public Class frmMain
     Private Sub frmMain_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' DoWork resets ToolStripProgressBar1.Value through Invoke, so the worker thread writes
         ' no control itself.
         System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
@@ -537,7 +537,7 @@ Public Class frmMain
         Return bIsWriteable
     End Function
     'Open Folders on grid click
-    Private Sub DataGridView2_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView2.CellDoubleClick
+    Private Sub DataGridView2_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView2.CellDoubleClick
 
         Try
             Dim myfolder As String = CStr(DataGridView2.SelectedRows.Item(0).Cells(0).Value)
@@ -756,41 +756,41 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Runs on double-click, not on a text change, and opens the shown path.
+    ''' Opens the shown path.
     ''' </summary>
-    Private Sub txtCats_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtCats.MouseDoubleClick
+    Private Sub txtCats_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtCats.MouseDoubleClick
         OpenFile(txtCats.Text)
     End Sub
 
-    Private Sub txtSymCats_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtSymCats.MouseDoubleClick
+    Private Sub txtSymCats_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtSymCats.MouseDoubleClick
         OpenFile(txtSymCats.Text)
     End Sub
 
-    Private Sub txtSyms_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtSyms.MouseDoubleClick
+    Private Sub txtSyms_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtSyms.MouseDoubleClick
         OpenFile(txtSyms.Text)
     End Sub
 
-    Private Sub txtMFGSupport_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtMFGSupport.MouseDoubleClick
+    Private Sub txtMFGSupport_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtMFGSupport.MouseDoubleClick
         OpenFile(txtMFGSupport.Text)
     End Sub
 
-    Private Sub txtR22_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtR22.MouseDoubleClick
+    Private Sub txtR22_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtR22.MouseDoubleClick
         OpenFile(txtR22.Text)
     End Sub
 
-    Private Sub txtR21_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtR21.MouseDoubleClick
+    Private Sub txtR21_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtR21.MouseDoubleClick
         OpenFile(txtR21.Text)
     End Sub
 
-    Private Sub txtR20_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtR20.MouseDoubleClick
+    Private Sub txtR20_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtR20.MouseDoubleClick
         OpenFile(txtR20.Text)
     End Sub
 
-    Private Sub txtR19_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtR19.MouseDoubleClick
+    Private Sub txtR19_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtR19.MouseDoubleClick
         OpenFile(txtR19.Text)
     End Sub
 
-    Private Sub txtR18_TextChanged(sender As System.Object, e As System.EventArgs) Handles txtR18.MouseDoubleClick
+    Private Sub txtR18_MouseDoubleClick(sender As System.Object, e As System.EventArgs) Handles txtR18.MouseDoubleClick
         OpenFile(txtR18.Text)
     End Sub
 
