@@ -29,9 +29,7 @@ Public Class frmFileChk
 			Try
 				Dim myperm As New CheckPerm
 				myperm.UserName = Environment.UserDomainName & "\" & Environment.UserName
-				' 1179926 is 0x120116, the sum FILE_GENERIC_WRITE gives in the enum below (0x20000
-				' + 2 + 256 + 16 + 4 + 0x100000), so the check asks for generic write access.
-				myperm.AccessMask = 1179926
+				myperm.AccessMask = FileAccessType.FILE_GENERIC_WRITE
 				myperm.Path = item
 				If myperm.HasAccess Then
 					chkpermissions = True
@@ -81,10 +79,9 @@ Public Class frmFileChk
 	End Function
 
 	''' <summary>
-	''' Despite its name this handles CellDoubleClick; with full-row selection the clicked row is
-	''' SelectedRows(0).
+	''' With full-row selection the double-clicked row is SelectedRows(0).
 	''' </summary>
-	Private Sub DataGridView1_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellDoubleClick
+	Private Sub DataGridView1_CellDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DataGridView1.CellDoubleClick
 		Try
 			Dim mylocation As String = DataGridView1.SelectedRows(0).Cells(0).Value
 			Process.Start(mylocation)
